@@ -1,0 +1,685 @@
+Imports System.Drawing.Drawing2D
+
+Partial Public Class FlickGrid
+    Inherits System.Windows.Forms.UserControl
+
+#Region "サブルーチン"
+
+    ''' <summary>
+    ''' Draws a bar in the cell for the percentage in wS. CDbl throws on text that is not numeric,
+    ''' and zero or negative values draw nothing.
+    ''' </summary>
+    Private Sub DrawGraph(ByVal gcr As Color, ByVal wS As String, ByVal grpDrc As enmGraphDirection, ByVal wRctBk As RectangleF)
+        Dim wd As Double = CDbl(wS)
+        If wd <= 0 Then Exit Sub
+
+        Dim cellWidth As Single = wRctBk.Width
+        Dim hsv() As Double = ConvertToHSV(gcr)
+        ' Entries are left padding, top padding, inner width and inner height of the cell.
+        Dim barMargin() As Integer = New Integer() {
+            m_clsCells.GraphPadding.Left,
+            m_clsCells.GraphPadding.Top,
+            cellWidth - (m_clsCells.GraphPadding.Left + m_clsCells.GraphPadding.Right),
+            wRctBk.Height - (m_clsCells.GraphPadding.Top + m_clsCells.GraphPadding.Bottom)}
+        Dim barWidth As Integer
+        If grpDrc = enmGraphDirection.LeftToRight OrElse grpDrc = enmGraphDirection.RightToLeft Then
+            ' Bar length scales the inner extent by the percentage. An inner width of 80 at 25
+            ' gives 20.
+            barWidth = CInt(barMargin(2) * (wd / 100))
+        Else
+            barWidth = CInt(barMargin(3) * (wd / 100))
+        End If
+
+        Dim xOffset As Integer = 0
+        If grpDrc = enmGraphDirection.RightToLeft Then
+            ' Right-to-left bars end at the right edge: 80 - 20 = 60 px shift. The bottom-to-top
+            ' case below works the same way vertically.
+            xOffset = barMargin(2) - barWidth
+        End If
+        Dim yOffset As Integer = 0
+        If grpDrc = enmGraphDirection.BottomToTop Then
+            yOffset = barMargin(3) - barWidth
+        End If
+
+        ' From here on the grown dimension holds the bar length, so every rectangle below is sized
+        ' to the bar, not the cell.
+        If grpDrc = enmGraphDirection.LeftToRight OrElse grpDrc = enmGraphDirection.RightToLeft Then
+            barMargin(2) = barWidth
+        Else
+            barMargin(3) = barWidth
+        End If
+
+        ' Thickness of the shading strip drawn under the bar. Horizontal bars use half the bar
+        ' thickness, capped by the bottom padding less 2. Vertical bars scale that padding by the
+        ' percentage. Never less than 1.
+        Dim skewWidth As Integer = 0
+        If wd > 0 Then
+            If grpDrc = enmGraphDirection.LeftToRight OrElse grpDrc = enmGraphDirection.RightToLeft Then
+                skewWidth = CInt(barMargin(3) / 2)
+                If skewWidth > m_clsCells.GraphPadding.Bottom - 2 Then
+                    skewWidth = m_clsCells.GraphPadding.Bottom - 2
+                End If
+                If skewWidth < 1 Then
+                    skewWidth = 1
+                End If
+            Else
+                skewWidth = m_clsCells.GraphPadding.Bottom - 2
+                skewWidth = CInt(skewWidth * (wd / 100))
+                If skewWidth < 1 Then
+                    skewWidth = 1
+                End If
+            End If
+        End If
+        Dim heighlightWidth As Integer = CInt(barMargin(2) / 2)
+
+        If barMargin(2) < 1 Then barMargin(2) = 1
+        If barMargin(3) < 1 Then barMargin(3) = 1
+        If skewWidth < 1 Then skewWidth = 1
+
+        ' Each row is one layer: start color, end color, brush rectangle, fill rectangle (Nothing
+        ' means the same as the brush), gradient mode. Layers are painted in row order, so later
+        ' ones cover earlier ones.
+        Dim grad(,) As Object
+        ReDim grad(6, 4)
+        ' Shading fades from 70 % alpha and 30 % saturation down to fully transparent.
+        grad(0, 0) = ConvertToColor(hsv(0) * 0.7, hsv(1), hsv(2) * 0.3, hsv(3))
+        grad(0, 1) = ConvertToColor(0, hsv(1), hsv(2) * 0.3, hsv(3))
+        grad(0, 2) = New Rectangle(m_clsCells.GraphPadding.Left, m_clsCells.GraphPadding.Top + barMargin(3) - 1, barMargin(2), skewWidth)
+        grad(0, 3) = Nothing
+        grad(0, 4) = LinearGradientMode.Vertical
+
+        grad(1, 0) = ConvertToColor(hsv(0), hsv(1), hsv(2), hsv(3) * 0.5)
+        grad(1, 1) = gcr
+        grad(1, 2) = New Rectangle(m_clsCells.GraphPadding.Left, m_clsCells.GraphPadding.Top + 2, barMargin(2), barMargin(3) - 4)
+        grad(1, 3) = Nothing
+        grad(1, 4) = LinearGradientMode.Horizontal
+
+        grad(2, 0) = gcr
+        grad(2, 1) = ConvertToColor(hsv(0), hsv(1), hsv(2), hsv(3) * 0.5)
+        grad(2, 2) = New Rectangle(m_clsCells.GraphPadding.Left, m_clsCells.GraphPadding.Top, barMargin(2), 2)
+        grad(2, 3) = Nothing
+        grad(2, 4) = LinearGradientMode.Vertical
+
+        grad(3, 0) = gcr
+        grad(3, 1) = ConvertToColor(hsv(0), hsv(1), hsv(2), hsv(3) * 0.5)
+        grad(3, 2) = New Rectangle(m_clsCells.GraphPadding.Left, m_clsCells.GraphPadding.Top + barMargin(3) - 2, barMargin(2), 2)
+        grad(3, 3) = Nothing
+        grad(3, 4) = LinearGradientMode.Horizontal
+
+        grad(4, 0) = gcr
+        grad(4, 1) = Color.White
+        grad(4, 2) = New Rectangle(m_clsCells.GraphPadding.Left + 1, m_clsCells.GraphPadding.Top + 1, heighlightWidth, 1)
+        grad(4, 3) = New Rectangle(m_clsCells.GraphPadding.Left + 2, m_clsCells.GraphPadding.Top + 1, heighlightWidth, 1)
+        grad(4, 4) = LinearGradientMode.Horizontal
+
+        grad(5, 0) = Color.White
+        grad(5, 1) = gcr
+        grad(5, 2) = New Rectangle(m_clsCells.GraphPadding.Left + barMargin(2) - heighlightWidth - 1, m_clsCells.GraphPadding.Top + 1, heighlightWidth, 1)
+        grad(5, 3) = New Rectangle(m_clsCells.GraphPadding.Left + barMargin(2) - heighlightWidth + 0, m_clsCells.GraphPadding.Top + 1, heighlightWidth, 1)
+        grad(5, 4) = LinearGradientMode.Horizontal
+
+        grad(6, 0) = ConvertToColor(hsv(0), hsv(1), hsv(2) * 0.3, hsv(3))
+        grad(6, 1) = ConvertToColor(hsv(0), hsv(1), hsv(2), hsv(3) * 0.5)
+        grad(6, 2) = New Rectangle(m_clsCells.GraphPadding.Left + barMargin(2) - 1, m_clsCells.GraphPadding.Top, 1, barMargin(3))
+        grad(6, 3) = Nothing
+        grad(6, 4) = LinearGradientMode.Vertical
+
+        For i As Integer = 0 To grad.GetUpperBound(0)
+            Dim c1 As Color = CType(grad(i, 0), Color)
+            Dim c2 As Color = CType(grad(i, 1), Color)
+            Dim r1 As Rectangle = CType(grad(i, 2), Rectangle)
+            ' LinearGradientBrush throws on a rectangle with zero width or height, hence the 1 px
+            ' minimum.
+            If r1.Height < 1 Then r1.Height = 1
+            If r1.Width < 1 Then r1.Width = 1
+            Dim r2 As Rectangle = CType(grad(i, 3), Rectangle)
+            ' An unset Rectangle in the object array compares equal to Nothing, so the brush
+            ' rectangle is reused for the fill.
+            If r2 = Nothing Then r2 = r1
+            If r2.Height < 1 Then r2.Height = 1
+            If r2.Width < 1 Then r2.Width = 1
+            ' Layer rectangles are relative to the cell. They are moved to the cell origin plus
+            ' the direction offset just before painting.
+            r1.X += CInt(wRctBk.X) + xOffset
+            r1.Y += CInt(wRctBk.Y) + yOffset
+            r2.X += CInt(wRctBk.X) + xOffset
+            r2.Y += CInt(wRctBk.Y) + yOffset
+            Dim m As LinearGradientMode = CInt(grad(i, 4))
+            Using gb As Drawing2D.LinearGradientBrush = New LinearGradientBrush(r1, c1, c2, m)
+                m_g.FillRectangle(gb, r2)
+            End Using
+        Next
+    End Sub
+    ''' <summary>
+    ''' Returns {alpha 0-255, hue in whole degrees, saturation 0-1, value 0-1}. Hue stays 0 for
+    ''' grays and black.
+    ''' </summary>
+    Private Function ConvertToHSV(ByVal c As Drawing.Color) As Double()
+        Dim a As Integer = c.A
+        Dim h As Integer
+        Dim s As Double
+        Dim v As Double
+        Dim R As Double = CDbl(c.R) / 255
+        Dim G As Double = CDbl(c.G) / 255
+        Dim B As Double = CDbl(c.B) / 255
+        Dim max As Double = Math.Max(Math.Max(R, G), B)
+        Dim min As Double = Math.Min(Math.Min(R, G), B)
+        If max - min <> 0 Then
+            If c.R >= c.G AndAlso c.R >= c.B Then
+                ' A red-dominant hue can come out negative, down to -60. ConvertToColor handles
+                ' this without wrapping: hue -30 gives Floor(-0.5) = -1, VB Mod keeps the sign
+                ' (-1), so Case Else applies with f = 0.5, the same as for hue 330.
+                h = CInt(60 * (G - B) / (max - min) + 0)
+            ElseIf c.G >= c.R AndAlso c.G >= c.B Then
+                h = CInt(60 * (B - R) / (max - min) + 120)
+            Else
+                h = CInt(60 * (R - G) / (max - min) + 240)
+            End If
+        End If
+        If max <> 0 Then
+            s = (max - min) / max
+        End If
+        v = max
+        Return New Double() {a, h, s, v}
+    End Function
+    ''' <summary>
+    ''' Takes arguments in the order ConvertToHSV returns them (a, h, s, v). Alpha is on the 0-255
+    ''' scale, s and v on 0-1.
+    ''' </summary>
+    Private Function ConvertToColor(ByVal a As Double, ByVal h As Integer, ByVal s As Double, ByVal v As Double) As Color
+        ' Zero saturation means hue does not matter, so every channel equals the value.
+        If s = 0 Then Return Color.FromArgb(CInt(a), CInt(v * 255), CInt(v * 255), CInt(v * 255))
+        Dim iSector As Integer = CInt(Math.Floor(h / 60) Mod 6)
+        Dim f As Double = h / 60 - iSector
+        Dim iP As Integer = CInt(Math.Floor(v * (1 - s) * 255))
+        Dim iQ As Integer = CInt(Math.Floor(v * (1 - (f * s)) * 255))
+        Dim iT As Integer = CInt(Math.Floor(v * (1 - ((1 - f) * s)) * 255))
+        Dim iV As Integer = CInt(Math.Floor(v * 255))
+        Dim ia As Integer = CInt(a)
+        Select Case iSector
+            Case 0 : Return Color.FromArgb(ia, iV, iT, iP)
+            Case 1 : Return Color.FromArgb(ia, iQ, iV, iP)
+            Case 2 : Return Color.FromArgb(ia, iP, iV, iT)
+            Case 3 : Return Color.FromArgb(ia, iP, iQ, iV)
+            Case 4 : Return Color.FromArgb(ia, iT, iP, iV)
+            Case Else : Return Color.FromArgb(ia, iV, iP, iQ)
+        End Select
+    End Function
+    Private Sub ScrollBarAutoVisible()
+        If m_blnScrollBar = False Then
+            With Me
+                .VScrollBar1.Visible = False
+                .HScrollBar1.Visible = False
+                .lbl2.Visible = False
+            End With
+            Exit Sub
+        End If
+        With Me
+            Dim hgtC As Integer = Me.ClientRectangle.Height
+            Dim wdtC As Integer = Me.ClientRectangle.Width
+            Dim hgtSb, wdtSb As Integer
+            Dim iTopAdj, iLftAdj As Integer
+            Dim hgtAll, wdtAll As Integer
+            Dim hgtTopHead As Integer
+            Dim blnVS, blnHS As Boolean
+            wY = 0
+            iTopAdj = 0
+            hgtTopHead = 0
+            For wR = 0 To .m_clsRows.MaxIndex
+                If wR = .m_clsRows.MostIndex2 Then
+                    ' The vertical bar's value is the pixel position of the first shown row plus
+                    ' the part of it already scrolled off.
+                    iTopAdj = wY + Math.Abs(.m_intAdjustY)
+                End If
+                wRow = .m_clsRows.Rows2(wR)
+                ' A row with no data counts at default height, a hidden row counts as 0, and a
+                ' non-positive height falls back to the default. ScrollBar_Scroll must size rows
+                ' the same way or scroll values drift from rows.
+                If wRow Is Nothing Then
+                    wY += .m_clsRows.DefaultHeight
+                Else
+                    If wRow.Visible = True Then
+                        If wRow.Height > 0 Then
+                            wY += wRow.Height
+                        Else
+                            wY += .m_clsRows.DefaultHeight
+                        End If
+                    End If
+                End If
+                ' Rows up to the header bottom stay fixed, so their total height is the scroll
+                ' minimum and is taken off the page size.
+                If wR = .m_clsRows.HeaderBottomRowIndex Then
+                    hgtTopHead = wY
+                End If
+            Next
+            wX = 0
+            iLftAdj = 0
+            wdtSb = 0
+            For wC = 0 To .m_clsCols.MaxIndex
+                If wC = .m_clsCols.MostIndex2 Then
+                    iLftAdj = wX + Math.Abs(.m_intAdjustX)
+                End If
+                wCol = .m_clsCols.Cols2(wC)
+                If wCol Is Nothing Then
+                    wX += .m_clsCols.DefaultWidth
+                Else
+                    If wCol.Visible = True Then
+                        If wCol.Width > 0 Then
+                            wX += wCol.Width
+                        Else
+                            wX += .m_clsCols.DefaultWidth
+                        End If
+                    End If
+                End If
+                If wC = .m_clsCols.HeaderRightColIndex Then
+                    wdtSb = wX
+                End If
+            Next
+            ' Showing one bar shrinks the client area for the other, so the test runs twice.
+            ' Content 500 px wide in a 510 px client needs no horizontal bar until a vertical bar
+            ' takes its width.
+            blnVS = wY > hgtC
+            blnHS = wX > wdtC
+            If blnVS = True Then
+                wdtC -= .VScrollBar1.Width
+            End If
+            If blnHS = True Then
+                hgtC -= .HScrollBar1.Height
+            End If
+            blnVS = wY > hgtC
+            blnHS = wX > wdtC
+            .VScrollBar1.SuspendLayout()
+            .HScrollBar1.SuspendLayout()
+            If blnVS = True AndAlso blnHS = True Then
+                .VScrollBar1.Height = Me.ClientRectangle.Height - .HScrollBar1.Height
+                .HScrollBar1.Width = Me.ClientRectangle.Width - .VScrollBar1.Width
+            ElseIf blnVS = True Then
+                .VScrollBar1.Height = Me.ClientRectangle.Height
+            ElseIf blnHS Then
+                .HScrollBar1.Width = Me.ClientRectangle.Width
+            End If
+            If wY > 0 Then
+                If blnVS = True Then
+                    .VScrollBar1.Minimum = hgtTopHead
+                    .VScrollBar1.Maximum = wY - 2
+                    .VScrollBar1.LargeChange = .VScrollBar1.Height - hgtTopHead
+                    .VScrollBar1.Value = iTopAdj
+                End If
+            End If
+            If wX > 0 Then
+                If blnHS = True Then
+                    .HScrollBar1.Minimum = wdtSb
+                    .HScrollBar1.Maximum = wX - 2
+                    .HScrollBar1.LargeChange = .HScrollBar1.Width - wdtSb
+                    .HScrollBar1.Value = iLftAdj
+                End If
+            End If
+            .VScrollBar1.Visible = blnVS
+            .HScrollBar1.Visible = blnHS
+            ' The label fills the corner square between the bars, so it is shown only when both
+            ' bars are.
+            .lbl2.Visible = (blnVS And blnHS)
+            .VScrollBar1.ResumeLayout()
+            .HScrollBar1.ResumeLayout()
+        End With
+    End Sub
+    Private Sub ScrollBar_Scroll(sender As Object, e As ScrollEventArgs) Handles VScrollBar1.Scroll, HScrollBar1.Scroll
+        suspendLayout2()
+        Dim ptrSb As Integer = e.NewValue
+        If sender Is VScrollBar1 Then
+            wR = 0
+            Do
+                Dim wH As Integer = 0
+                wRow = m_clsRows.Rows2(wR)
+                If wRow Is Nothing Then
+                    wH = m_clsRows.DefaultHeight
+                Else
+                    If wRow.Visible = True Then
+                        If wRow.Height > 0 Then
+                            wH = wRow.Height
+                        Else
+                            wH = m_clsRows.DefaultHeight
+                        End If
+                    End If
+                End If
+                ' Pixel scroll value becomes a top row index plus a pixel offset. With 20 px rows
+                ' and a value of 50, rows 0 and 1 use up 40 px, row 2 becomes the top row and
+                ' m_intAdjustY becomes -10, so its upper 10 px are hidden.
+                If ptrSb < wH Then
+                    m_intAdjustY = ptrSb * -1
+                    ptrSb = 0
+                    Exit Do
+                ElseIf ptrSb = wH Then
+                    m_intAdjustY = 0
+                    ptrSb -= wH
+                Else
+                    ptrSb -= wH
+                End If
+                wR += 1
+            Loop While ptrSb <> 0
+            ' Skip hidden rows so MostIndex2 lands on a visible row, or on an index where Rows2
+            ' gives Nothing (drawn at default height).
+            Do
+                wRow = m_clsRows.Rows2(wR)
+                If wRow Is Nothing Then
+                    Exit Do
+                ElseIf wRow.Visible Then
+                    Exit Do
+                End If
+                wR += 1
+            Loop
+            m_clsRows.MostIndex2 = wR
+        Else
+            wC = 0
+            Do
+                Dim wW As Integer = 0
+                wCol = m_clsCols.Cols2(wC)
+                If wCol Is Nothing Then
+                    wW = m_clsCols.DefaultWidth
+                Else
+                    If wCol.Visible = True Then
+                        If wCol.Width > 0 Then
+                            wW = wCol.Width
+                        Else
+                            wW = m_clsCols.DefaultWidth
+                        End If
+                    End If
+                End If
+                If ptrSb < wW Then
+                    m_intAdjustX = ptrSb * -1
+                    ptrSb = 0
+                    Exit Do
+                ElseIf ptrSb = wW Then
+                    m_intAdjustX = 0
+                    ptrSb -= wW
+                Else
+                    ptrSb -= wW
+                End If
+                wC += 1
+            Loop While ptrSb <> 0
+            ' Same conversion for columns. Partial scroll into the first shown column goes into
+            ' m_intAdjustX as a negative pixel count.
+            Do
+                wCol = m_clsCols.Cols2(wC)
+                If wCol Is Nothing Then
+                    Exit Do
+                ElseIf wCol.Visible Then
+                    Exit Do
+                End If
+                wC += 1
+            Loop
+            m_clsCols.MostIndex2 = wC
+        End If
+        ResumeLayout2(False)
+        DrawGrid()
+    End Sub
+    'リサイズイベント（まずsystem.windows.forms.userControl）クラスのOnResizeが呼ばれる
+    'オーバーライドせずに、このイベントプロシージャを作成
+    Private Sub UnfiniGrid_SizeChanged(sender As Object, _
+      e As System.EventArgs) Handles Me.SizeChanged
+        suspendLayout2()
+        ' Detach the bitmap before disposing it so the control never holds a disposed background
+        ' image.
+        Me.BackgroundImage = Nothing
+        If Not m_g Is Nothing Then
+            m_g.Dispose()
+        End If
+        If Not m_Img Is Nothing Then
+            m_Img.Dispose()
+        End If
+        m_g = Nothing
+        m_Img = Nothing
+        ' A Bitmap cannot have zero width or height. At zero size the buffer and its Graphics stay
+        ' Nothing.
+        If Me.Width <> 0 AndAlso Me.Height <> 0 Then
+            m_Img = New Bitmap(Me.ClientRectangle.Width, Me.ClientRectangle.Height)
+            m_g = Graphics.FromImage(m_Img)
+            With Me
+                ' Scroll bars and the corner label are pinned to the right and bottom edges after
+                ' every resize.
+                VScrollBar1.Left = .ClientRectangle.Width - VScrollBar1.Width
+                HScrollBar1.Top = .ClientRectangle.Height - HScrollBar1.Height
+                lbl2.Left = .ClientRectangle.Width - lbl2.Width
+                lbl2.Top = .ClientRectangle.Height - lbl2.Height
+            End With
+        End If
+        Me.BackgroundImage = m_Img
+        ResumeLayout2(False)
+        DrawGrid()
+    End Sub
+    Private Sub AGrid_LostFocus(sender As Object, e As System.EventArgs) Handles Me.LostFocus
+        DrawGrid()
+        m_blnLostFocus = True
+    End Sub
+    Private Sub AGrid_GotFocus(sender As Object, e As System.EventArgs) Handles Me.GotFocus
+        DrawGrid()
+    End Sub
+
+    Private Sub MeDispose()
+        ' Clear runs first, while the row, column and cell collections are still assigned.
+        Clear(False)
+        m_clsDefaultStyle = Nothing
+        If Not m_GridBackColor Is Nothing Then
+            m_GridBackColor.Dispose()
+        End If
+        m_GridBackColor = Nothing
+        m_clsSelectedCells.Cells.Clear()
+        m_clsSelectedCells.Cells = Nothing
+        ' These brushes are disposed without a Nothing check, so they must exist before this runs.
+        m_blsSelectedCellBackColor.Dispose()
+        m_blsSelectedCellBackColor = Nothing
+        m_blsSelectedCellForeColor.Dispose()
+        m_blsSelectedCellForeColor = Nothing
+        m_clsRows.Dispose()
+        m_clsRows = Nothing
+        m_clsCols.Dispose()
+        m_clsCols = Nothing
+        m_clsCells.Dispose()
+        m_clsCells = Nothing
+    End Sub
+
+    ''' <summary>
+    ''' addCnt 0 trims entries past the current MaxIndex after shrinking, -1 removes the row or
+    ''' column at Row or Col, and 1 inserts there. A negative Row or Col leaves that axis untouched.
+    ''' </summary>
+    Private Sub SelectedCellRefresh(ByVal Row As Integer, ByVal Col As Integer, ByVal addCnt As Integer)
+        '//行の挿入（変更）、削除
+        Dim blnFind As Boolean
+        Dim adr As Address
+        ' Goes backwards so RemoveAt does not shift entries not yet visited.
+        For i As Integer = m_clsSelectedCells.Cells.Count - 1 To 0 Step -1
+            adr = m_clsSelectedCells.Cells(i)
+            ' A -1 row or column in an address is never shifted or removed.
+            If adr.Row <> -1 AndAlso Row >= 0 Then
+                Select Case addCnt
+                    Case 0
+                        If adr.Row > m_clsRows.MaxIndex Then
+                            m_clsSelectedCells.Cells.RemoveAt(i)
+                        End If
+                    Case -1
+                        If adr.Row = Row Then
+                            m_clsSelectedCells.Cells.RemoveAt(i)
+                        ElseIf adr.Row > Row Then
+                            adr.Row -= 1
+                        End If
+                    Case 1
+                        If adr.Row >= Row Then
+                            adr.Row += 1
+                            If adr.Row > m_clsRows.MaxIndex Then
+                                m_clsSelectedCells.Cells.RemoveAt(i)
+                            End If
+                        End If
+                End Select
+            End If
+            If adr.Col <> -1 AndAlso Col >= 0 Then
+                Select Case addCnt
+                    Case 0
+                        If adr.Col > m_clsCols.MaxIndex Then
+                            m_clsSelectedCells.Cells.RemoveAt(i)
+                        End If
+                    Case -1
+                        If adr.Col = Col Then
+                            m_clsSelectedCells.Cells.RemoveAt(i)
+                        ElseIf adr.Col > Col Then
+                            adr.Col -= 1
+                        End If
+                    Case 1
+                        If adr.Col >= Col Then
+                            adr.Col += 1
+                            If adr.Col > m_clsCols.MaxIndex Then
+                                m_clsSelectedCells.Cells.RemoveAt(i)
+                            End If
+                        End If
+                End Select
+            End If
+        Next
+        If m_adrActiveCell.Row <> -1 AndAlso Row >= 0 Then
+            Select Case addCnt
+                Case 0
+                    If m_adrActiveCell.Row > m_clsRows.MaxIndex Then
+                        blnFind = False
+                        ' The active cell moves to the last row below the headers that is visible
+                        ' or has no data, or to -1 if there is none.
+                        For i As Integer = m_clsRows.MaxIndex To m_clsRows.HeaderBottomRowIndex + 1 Step -1
+                            Dim rd As RowData = m_clsRows.Rows2(i)
+                            If rd Is Nothing OrElse rd.Visible = True Then
+                                m_adrActiveCell.Row = i
+                                blnFind = True
+                                Exit For
+                            End If
+                        Next
+                        If blnFind = False Then m_adrActiveCell.Row = -1
+                    End If
+                Case -1
+                    If m_adrActiveCell.Row = Row Then
+                        blnFind = False
+                        ' After the removal the following row has this index, so search forward
+                        ' from it first, then back toward the headers.
+                        For i As Integer = m_adrActiveCell.Row To m_clsRows.MaxIndex
+                            Dim rd As RowData = m_clsRows.Rows2(i)
+                            If rd Is Nothing OrElse rd.Visible = True Then
+                                m_adrActiveCell.Row = i
+                                blnFind = True
+                                Exit For
+                            End If
+                        Next
+                        If blnFind = False Then
+                            For i As Integer = m_adrActiveCell.Row - 1 To m_clsRows.HeaderBottomRowIndex + 1 Step -1
+                                Dim rd As RowData = m_clsRows.Rows2(i)
+                                If rd Is Nothing OrElse rd.Visible = True Then
+                                    m_adrActiveCell.Row = i
+                                    blnFind = True
+                                    Exit For
+                                End If
+                            Next
+                        End If
+                        If blnFind = False Then m_adrActiveCell.Row = -1
+                    ElseIf m_adrActiveCell.Row > Row Then
+                        m_adrActiveCell.Row -= 1
+                    End If
+                Case 1
+                    If m_adrActiveCell.Row >= Row Then
+                        m_adrActiveCell.Row += 1
+                        If m_adrActiveCell.Row > m_clsRows.MaxIndex Then
+                            blnFind = False
+                            For i As Integer = m_clsRows.MaxIndex To m_clsRows.HeaderBottomRowIndex + 1 Step -1
+                                Dim rd As RowData = m_clsRows.Rows2(i)
+                                If rd Is Nothing OrElse rd.Visible = True Then
+                                    m_adrActiveCell.Row = i
+                                    blnFind = True
+                                    Exit For
+                                End If
+                            Next
+                            If blnFind = False Then m_adrActiveCell.Row = -1
+                        End If
+                    End If
+            End Select
+        End If
+        If m_adrActiveCell.Col <> -1 AndAlso Col >= 0 Then
+            Select Case addCnt
+                Case 0
+                    If m_adrActiveCell.Col > m_clsCols.MaxIndex Then
+                        blnFind = False
+                        For i As Integer = m_clsCols.MaxIndex To m_clsCols.HeaderRightColIndex + 1 Step -1
+                            Dim cd As ColData = m_clsCols.Cols2(i)
+                            If cd Is Nothing OrElse cd.Visible = True Then
+                                m_adrActiveCell.Col = i
+                                blnFind = True
+                                Exit For
+                            End If
+                        Next
+                        If blnFind = False Then m_adrActiveCell.Col = -1
+                    End If
+                Case -1
+                    If m_adrActiveCell.Col = Col Then
+                        blnFind = False
+                        For i As Integer = m_adrActiveCell.Col To m_clsCols.MaxIndex
+                            Dim cd As ColData = m_clsCols.Cols2(i)
+                            If cd Is Nothing OrElse cd.Visible = True Then
+                                m_adrActiveCell.Col = i
+                                blnFind = True
+                                Exit For
+                            End If
+                        Next
+                        If blnFind = False Then
+                            For i As Integer = m_adrActiveCell.Col - 1 To m_clsCols.HeaderRightColIndex + 1 Step -1
+                                Dim cd As ColData = m_clsCols.Cols2(i)
+                                If cd Is Nothing OrElse cd.Visible = True Then
+                                    m_adrActiveCell.Col = i
+                                    blnFind = True
+                                    Exit For
+                                End If
+                            Next
+                        End If
+                        If blnFind = False Then m_adrActiveCell.Col = -1
+                    ElseIf m_adrActiveCell.Col > Col Then
+                        m_adrActiveCell.Col -= 1
+                    End If
+                Case 1
+                    If m_adrActiveCell.Col >= Col Then
+                        m_adrActiveCell.Col += 1
+                        If m_adrActiveCell.Col > m_clsCols.MaxIndex Then
+                            blnFind = False
+                            For i As Integer = m_clsCols.MaxIndex To m_clsCols.HeaderRightColIndex + 1 Step -1
+                                Dim cd As ColData = m_clsCols.Cols2(i)
+                                If cd Is Nothing OrElse cd.Visible = True Then
+                                    m_adrActiveCell.Col = i
+                                    blnFind = True
+                                    Exit For
+                                End If
+                            Next
+                            If blnFind = False Then m_adrActiveCell.Col = -1
+                        End If
+                    End If
+            End Select
+        End If
+        ' With no data rows or columns beyond the headers for the current mode, no active cell can
+        ' exist.
+        Select Case m_enmSelectedMode
+            Case enmSelectedMode.SingleRow, enmSelectedMode.RangeRow, enmSelectedMode.MultiRow
+                If m_clsRows.MaxIndex <= m_clsRows.HeaderBottomRowIndex Then
+                    m_adrActiveCell.Row = -1
+                    m_adrActiveCell.Col = -1
+                End If
+            Case enmSelectedMode.SingleCol, enmSelectedMode.RangeCol, enmSelectedMode.MultiCol
+                If m_clsCols.MaxIndex <= m_clsCols.HeaderRightColIndex Then
+                    m_adrActiveCell.Row = -1
+                    m_adrActiveCell.Col = -1
+                End If
+            Case enmSelectedMode.SingleCell, enmSelectedMode.RangeCell, enmSelectedMode.MultiCell
+                If m_clsRows.MaxIndex <= m_clsRows.HeaderBottomRowIndex OrElse _
+                   m_clsCols.MaxIndex <= m_clsCols.HeaderRightColIndex Then
+                    m_adrActiveCell.Row = -1
+                    m_adrActiveCell.Col = -1
+                End If
+        End Select
+        ' The selection is never left empty. At worst it holds a copy of the active cell, which
+        ' may be (-1, -1).
+        If m_clsSelectedCells.Cells.Count = 0 Then
+            m_clsSelectedCells.Cells.Add(m_adrActiveCell.Clone())
+        End If
+    End Sub
+
+#End Region
+
+End Class
