@@ -1,6 +1,6 @@
 Option Strict On
 Option Explicit On
-Imports FlickGrid.FlickGridEventArgs.enmEventType
+Imports FlickGrid.FlickGrid.FlickGridEventArgs.enmEventType
 
 Partial Public Class FlickGrid
     Inherits System.Windows.Forms.UserControl
@@ -371,16 +371,12 @@ Partial Public Class FlickGrid
                     If Value Is Nothing Then Return wR
                 Else
                     If DataTextMode = False Then
-                        ' 'Is' compares object references, so a cell matches only when Value is
-                        ' the very same object as DataValue. An equal value held in a different
-                        ' object, such as a separately boxed number or a string built separately,
-                        ' does not match.
-                        If Value Is wCell.DataValue Then
+                        If Object.Equals(Value, wCell.DataValue) Then
                             'DataValue比較
                             Return wR
                         End If
                     Else
-                        If Value Is wCell.DataText Then
+                        If Object.Equals(Value, wCell.DataText) Then
                             'DataText比較
                             Return wR
                         End If
@@ -394,12 +390,12 @@ Partial Public Class FlickGrid
                     If Value IsNot Nothing Then Return wR
                 Else
                     If DataTextMode = False Then
-                        If Value IsNot wCell.DataValue Then
+                        If Not Object.Equals(Value, wCell.DataValue) Then
                             'DataValue比較
                             Return wR
                         End If
                     Else
-                        If Value IsNot wCell.DataText Then
+                        If Not Object.Equals(Value, wCell.DataText) Then
                             'DataText比較
                             Return wR
                         End If
@@ -524,12 +520,12 @@ Partial Public Class FlickGrid
                     If Value Is Nothing Then Return wC
                 Else
                     If Not DataTextMode Then
-                        If Value Is wCell.DataValue Then
+                        If Object.Equals(Value, wCell.DataValue) Then
                             'DataValue比較
                             Return wC
                         End If
                     Else
-                        If Value Is wCell.DataText Then
+                        If Object.Equals(Value, wCell.DataText) Then
                             'DataText比較
                             Return wC
                         End If
@@ -543,12 +539,12 @@ Partial Public Class FlickGrid
                     If Value IsNot Nothing Then Return wC
                 Else
                     If Not DataTextMode Then
-                        If Value IsNot wCell.DataValue Then
+                        If Not Object.Equals(Value, wCell.DataValue) Then
                             'DataValue比較
                             Return wC
                         End If
                     Else
-                        If Value IsNot wCell.DataText Then
+                        If Not Object.Equals(Value, wCell.DataText) Then
                             'DataText比較
                             Return wC
                         End If
@@ -619,12 +615,12 @@ Partial Public Class FlickGrid
                         If Value Is Nothing Then Return New Point(wR, wC)
                     Else
                         If DataTextMode = False Then
-                            If Value Is wCell.DataValue Then
+                            If Object.Equals(Value, wCell.DataValue) Then
                                 'DataValue比較
                                 Return New Point(wR, wC)
                             End If
                         Else
-                            If Value Is wCell.DataText Then
+                            If Object.Equals(Value, wCell.DataText) Then
                                 'DataText比較
                                 Return New Point(wR, wC)
                             End If
@@ -638,12 +634,12 @@ Partial Public Class FlickGrid
                         If Value IsNot Nothing Then Return New Point(wR, wC)
                     Else
                         If DataTextMode = False Then
-                            If Value IsNot wCell.DataValue Then
+                            If Not Object.Equals(Value, wCell.DataValue) Then
                                 'DataValue比較
                                 Return New Point(wR, wC)
                             End If
                         Else
-                            If Value IsNot wCell.DataText Then
+                            If Not Object.Equals(Value, wCell.DataText) Then
                                 'DataText比較
                                 Return New Point(wR, wC)
                             End If
@@ -714,12 +710,12 @@ Partial Public Class FlickGrid
                         If Value Is Nothing Then Return New Point(wR, wC)
                     Else
                         If DataTextMode = False Then
-                            If Value Is wCell.DataValue Then
+                            If Object.Equals(Value, wCell.DataValue) Then
                                 'DataValue比較
                                 Return New Point(wR, wC)
                             End If
                         Else
-                            If Value Is wCell.DataText Then
+                            If Object.Equals(Value, wCell.DataText) Then
                                 'DataText比較
                                 Return New Point(wR, wC)
                             End If
@@ -733,12 +729,12 @@ Partial Public Class FlickGrid
                         If Value IsNot Nothing Then Return New Point(wR, wC)
                     Else
                         If DataTextMode = False Then
-                            If Value IsNot wCell.DataValue Then
+                            If Not Object.Equals(Value, wCell.DataValue) Then
                                 'DataValue比較
                                 Return New Point(wR, wC)
                             End If
                         Else
-                            If Value IsNot wCell.DataText Then
+                            If Not Object.Equals(Value, wCell.DataText) Then
                                 'DataText比較
                                 Return New Point(wR, wC)
                             End If
@@ -967,7 +963,7 @@ Partial Public Class FlickGrid
             AutoAddRowCol((-1), 0)
 
         ElseIf e.KeyCode = Keys.Down AndAlso _
-               m_adrActiveCell.Row = m_clsRows(False) Then
+               m_adrActiveCell.Row = m_clsRows.LeastIndex(False) Then
 
             AutoAddRowCol(1, 0)
 
@@ -978,7 +974,7 @@ Partial Public Class FlickGrid
             AutoAddRowCol(0, (-1))
 
         ElseIf e.KeyCode = Keys.Right AndAlso _
-               m_adrActiveCell.Col = m_clsCols(False) Then
+               m_adrActiveCell.Col = m_clsCols.LeastIndex(False) Then
 
             AutoAddRowCol(0, 1)
         End If

@@ -11,8 +11,8 @@ Partial Public Class FlickGrid
             Return
         End If
 
-        ' Column-header clicks are ignored in SingleRow and RangeRow modes. Other modes fall
-        ' through.
+        ' Column-header clicks are ignored in SingleRow and RangeRow modes, and row-header clicks
+        ' in SingleCol and RangeCol modes. Other modes fall through.
         If intMouseRow <= m_clsRows.HeaderBottomRowIndex AndAlso intMouseCol > m_clsCols.HeaderRightColIndex AndAlso intMouseCol <= m_clsCols.MaxIndex Then
             'cell-head
             If m_enmSelectedMode = enmSelectedMode.SingleRow Then
@@ -25,11 +25,11 @@ Partial Public Class FlickGrid
 
         ElseIf intMouseCol <= m_clsCols.HeaderRightColIndex AndAlso intMouseRow > m_clsRows.HeaderBottomRowIndex AndAlso intMouseRow <= m_clsRows.MaxIndex Then
             'head-cell
-            If m_enmSelectedMode = enmSelectedMode.SingleRow Then
+            If m_enmSelectedMode = enmSelectedMode.SingleCol Then
                 Return
-            ElseIf m_enmSelectedMode = enmSelectedMode.RangeRow Then
+            ElseIf m_enmSelectedMode = enmSelectedMode.RangeCol Then
                 Return
-            ElseIf m_enmSelectedMode = enmSelectedMode.RangeRow Then
+            ElseIf m_enmSelectedMode = enmSelectedMode.RangeCol Then
                 Return
             End If
 
@@ -455,6 +455,7 @@ Partial Public Class FlickGrid
             If m_blnStartedTextEditorWithSingleClick _
                 OrElse (m_blnStartedTextEditorWithSingleClick = False AndAlso e.Clicks > 1) Then
                 m_enmEditorStatus = enmEditorStatus.BeginEdit
+                BeginEditor()
             End If
         End If
 
@@ -466,6 +467,96 @@ Partial Public Class FlickGrid
             m_mouseCapture = True
         End If
 
+    End Sub
+    ''' <summary>
+    ''' BeginEdit時、アクティブセルの入力コントロールの種類（スタイルの優先順で解決）に応じた入力コントロールを
+    ''' セル上に表示し、Editingとします。チェックボックスはコントロールを表示せずBoolean値を反転します。
+    ''' 見出しセル、None、Buttonは編集しません。
+    ''' </summary>
+    Private Sub BeginEditor()
+        Dim intRow As Integer = m_adrActiveCell.Row
+        Dim intCol As Integer = m_adrActiveCell.Col
+        EndEditor(True)
+        m_enmEditorStatus = enmEditorStatus.None
+        If intRow <= m_clsRows.HeaderBottomRowIndex OrElse intCol <= m_clsCols.HeaderRightColIndex OrElse intRow < 0 OrElse intCol < 0 Then Exit Sub
+        wCell = m_clsCells(intRow, intCol)
+        Dim clsStyles() As Style = GetStyles(wCell, intRow, intCol)
+        Select Case StyleValue(clsStyles, Function(s) s.InputControlType, enmInputControlType.None)
+            Case enmInputControlType.CheckBox, enmInputControlType.CheckBoxEx
+                wCell.DataValue = Not (TypeOf wCell.DataValue Is Boolean AndAlso CBool(wCell.DataValue))
+                Exit Sub
+            Case enmInputControlType.Text
+                m_ctlEditor = New TextBox With {.BorderStyle = BorderStyle.None, .Text = wCell.DataText}
+            Case enmInputControlType.PullDownList
+                Dim clsPullDownList As PullDownList = StyleValue(clsStyles, Function(s) s.PullDownList, Nothing)
+                Dim cmbEditor As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList}
+                If clsPullDownList IsNot Nothing Then
+                    cmbEditor.DisplayMember = clsPullDownList.DisplayMember
+                    cmbEditor.ValueMember = clsPullDownList.ValueMember
+                    cmbEditor.DataSource = clsPullDownList.DataSource
+                End If
+                m_ctlEditor = cmbEditor
+            Case enmInputControlType.DateTimePicker
+                m_ctlEditor = New DateTimePicker
+                If TypeOf wCell.DataValue Is Date Then CType(m_ctlEditor, DateTimePicker).Value = CDate(wCell.DataValue)
+            Case enmInputControlType.NumericUpDown
+                m_ctlEditor = New NumericUpDown With {.BorderStyle = BorderStyle.None, .Minimum = Decimal.MinValue, .Maximum = Decimal.MaxValue}
+                If IsNumeric(wCell.DataValue) Then CType(m_ctlEditor, NumericUpDown).Value = CDec(wCell.DataValue)
+            Case Else
+                Exit Sub
+        End Select
+        '編集するセルはTagに保持
+        m_ctlEditor.Tag = wCell
+        m_ctlEditor.Font = Me.Font
+        m_ctlEditor.Bounds = New Rectangle(m_clsCols.HeaderWidth + m_intAdjustX + GetSpanSize(False, m_clsCols.MostIndex2, intCol - 1), _
+                                           m_clsRows.HeaderHeight + m_intAdjustY + GetSpanSize(True, m_clsRows.MostIndex2, intRow - 1), _
+                                           GetColWidth(intCol), GetRowHeight(intRow))
+        AddHandler m_ctlEditor.KeyDown, AddressOf Editor_KeyDown
+        AddHandler m_ctlEditor.Leave, AddressOf Editor_Leave
+        Me.Controls.Add(m_ctlEditor)
+        m_ctlEditor.BringToFront()
+        If TypeOf m_ctlEditor Is ComboBox AndAlso wCell.DataValue IsNot Nothing Then CType(m_ctlEditor, ComboBox).SelectedValue = wCell.DataValue
+        m_enmEditorStatus = enmEditorStatus.Editing
+        m_ctlEditor.Focus()
+    End Sub
+    ''' <summary>
+    ''' 入力コントロールを閉じます。blnCommit=True時は入力値をセルのDataValueへ設定します（CellDataValueChangeで
+    ''' キャンセルされた場合は元の値のまま）。プルダウンリストは選択アイテムをDataItemへ設定します。
+    ''' </summary>
+    Private Sub EndEditor(ByVal blnCommit As Boolean)
+        If m_ctlEditor Is Nothing Then Exit Sub
+        Dim ctlEditor As Control = m_ctlEditor
+        m_ctlEditor = Nothing
+        If blnCommit Then
+            wCell = CType(ctlEditor.Tag, CellData)
+            If TypeOf ctlEditor Is ComboBox Then
+                Dim objItem As Object = CType(ctlEditor, ComboBox).SelectedItem
+                If TypeOf objItem Is DataRowView Then objItem = CType(objItem, DataRowView).Row
+                wCell.DataValue = CType(ctlEditor, ComboBox).SelectedValue
+                If Object.Equals(wCell.DataValue, CType(ctlEditor, ComboBox).SelectedValue) Then wCell.DataItem = objItem
+            ElseIf TypeOf ctlEditor Is DateTimePicker Then
+                wCell.DataValue = CType(ctlEditor, DateTimePicker).Value
+            ElseIf TypeOf ctlEditor Is NumericUpDown Then
+                wCell.DataValue = CType(ctlEditor, NumericUpDown).Value
+            ElseIf ctlEditor.Text <> wCell.DataText Then
+                wCell.DataValue = ctlEditor.Text
+            End If
+        End If
+        Me.Controls.Remove(ctlEditor)
+        ctlEditor.Dispose()
+        m_enmEditorStatus = enmEditorStatus.None
+        DrawGrid()
+        Me.Focus()
+    End Sub
+    Private Sub Editor_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
+        If e.KeyCode = Keys.Enter Then
+            EndEditor(True)
+        ElseIf e.KeyCode = Keys.Escape Then
+            EndEditor(False)
+        End If
+    End Sub
+    Private Sub Editor_Leave(ByVal sender As Object, ByVal e As EventArgs)
+        EndEditor(True)
     End Sub
     Private Function GetSelectedCellsClone(ByVal Source As List(Of Address)) As List(Of Address)
         Dim ad As Address

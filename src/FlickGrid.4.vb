@@ -205,6 +205,272 @@ Partial Public Class FlickGrid
             Case Else : Return Color.FromArgb(ia, iV, iP, iQ)
         End Select
     End Function
+    ''' <summary>
+    ''' 1領域分のセルを描画します。intX,intYは先頭セルの描画位置、intCol,intRowは先頭の列・行、
+    ''' intLeft,intTopは領域の左端・上端です。見出し領域は見出しの行・列まで、それ以外はMaxIndexか
+    ''' コントロールの端までを描画し、行・列の末端より先はGridBackColorのままとします。
+    ''' </summary>
+    Private Sub DrawCell(ByVal intX As Integer, ByVal intY As Integer, ByVal intCol As Integer, ByVal intRow As Integer, ByVal intLeft As Integer, ByVal intTop As Integer, ByVal enmHeader As enmIsHeaderCell)
+        Dim blnHead As Boolean = enmHeader <> enmIsHeaderCell.None
+        Dim intEdRow As Integer = m_clsRows.MaxIndex
+        Dim intEdCol As Integer = m_clsCols.MaxIndex
+        If enmHeader = enmIsHeaderCell.RowColHeader OrElse enmHeader = enmIsHeaderCell.ColHeader Then intEdRow = m_clsRows.HeaderBottomRowIndex
+        If enmHeader = enmIsHeaderCell.RowColHeader OrElse enmHeader = enmIsHeaderCell.RowHeader Then intEdCol = m_clsCols.HeaderRightColIndex
+        Dim lstMerge As New List(Of Address)
+        Dim intR0, intC0 As Integer
+
+        m_g.FillRectangle(m_GridBackColor, intLeft, intTop, Me.Width - intLeft, Me.Height - intTop)
+        '見出しの境界線色は、無指定（Color.Empty。PenによってはARGB値0で返る）時はセルの境界線色
+        Using penRight As New Pen(If(blnHead AndAlso m_clsCells.HeadBorderRightColor.ToArgb() <> 0, m_clsCells.HeadBorderRightColor, m_clsCells.BorderRightColor)), _
+              penUnder As New Pen(If(blnHead AndAlso m_clsCells.HeadBorderUnderColor.ToArgb() <> 0, m_clsCells.HeadBorderUnderColor, m_clsCells.BorderUnderColor))
+            wY = intY
+            For intR As Integer = intRow To intEdRow
+                If wY >= Me.Height Then Exit For
+                wRow = m_clsRows.Rows2(intR)
+                If wRow Is Nothing OrElse wRow.Visible Then
+                    wH = GetRowHeight(intR)
+                    wX = intX
+                    For intC As Integer = intCol To intEdCol
+                        If wX >= Me.Width Then Exit For
+                        wCol = m_clsCols.Cols2(intC)
+                        If wCol Is Nothing OrElse wCol.Visible Then
+                            wW = GetColWidth(intC)
+                            wRctBk = New RectangleF(wX, wY, wW, wH)
+                            intR0 = intR
+                            intC0 = intC
+                            wCell = m_clsCells.Cells2(intR, intC)
+                            wAdr = Nothing
+                            If wCell IsNot Nothing Then wAdr = wCell.MergeSize
+                            If wAdr IsNot Nothing AndAlso wAdr.Row + wAdr.Col < 0 Then
+                                '結合範囲内のセルは結合元セルに従う
+                                intR0 += wAdr.Row
+                                intC0 += wAdr.Col
+                                wAdr = m_clsCells.Cells2(intR0, intC0)?.MergeSize
+                            End If
+                            If wAdr Is Nothing Then
+                                DrawCellOne(intR, intC, intR, intC, blnHead, penRight, penUnder)
+                            ElseIf Not lstMerge.Contains(New Address(intR0, intC0)) Then
+                                '結合セルは結合元セルの位置から結合範囲全体へ1度だけ描画（結合元がスクロールで隠れていても）
+                                lstMerge.Add(New Address(intR0, intC0))
+                                wRctBk = New RectangleF(wX - GetSpanSize(False, intC0, intC - 1), wY - GetSpanSize(True, intR0, intR - 1), _
+                                                        GetSpanSize(False, intC0, intC0 + wAdr.Col), GetSpanSize(True, intR0, intR0 + wAdr.Row))
+                                DrawCellOne(intR0, intC0, intR0 + wAdr.Row, intC0 + wAdr.Col, blnHead, penRight, penUnder)
+                            End If
+                            wX += wW
+                        End If
+                    Next
+                    wY += wH
+                End If
+            Next
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' wRctBkの位置に1セル（結合時はintRow2,intCol2までの結合範囲）の背景、グラフ、入力コントロール、
+    ''' 前景、境界線、アクティブセル枠を描画します。
+    ''' </summary>
+    Private Sub DrawCellOne(ByVal intRow As Integer, ByVal intCol As Integer, ByVal intRow2 As Integer, ByVal intCol2 As Integer, ByVal blnHead As Boolean, ByVal penRight As Pen, ByVal penUnder As Pen)
+        wCell = m_clsCells.Cells2(intRow, intCol)
+        Dim clsStyles() As Style = GetStyles(wCell, intRow, intCol)
+        Dim blnActive As Boolean = Not blnHead AndAlso m_adrActiveCell.Row >= intRow AndAlso m_adrActiveCell.Row <= intRow2 AndAlso _
+                                   m_adrActiveCell.Col >= intCol AndAlso m_adrActiveCell.Col <= intCol2
+        '選択セル（-1は行全体・列全体）。見出しは選択表示しない
+        Dim blnSelected As Boolean = False
+        If Not blnHead AndAlso m_enmSelectedMode <> enmSelectedMode.None Then
+            For Each adr As Address In m_clsSelectedCells.Cells
+                If (adr.Row = -1 OrElse adr.Row = intRow) AndAlso (adr.Col = -1 OrElse adr.Col = intCol) Then blnSelected = True
+            Next
+        End If
+        Dim stt As GraphicsState = m_g.Save()
+        m_g.SetClip(wRctBk, CombineMode.Intersect)
+
+        '背景
+        Dim clrBack As Color = StyleValue(clsStyles, Function(s) s.BackColor, Color.Empty)
+        Dim clrBack2 As Color = StyleValue(clsStyles, Function(s) s.BackColor2, Color.Empty)
+        If blnSelected Then
+            m_g.FillRectangle(m_blsSelectedCellBackColor, wRctBk)
+        ElseIf Not clrBack2.IsEmpty Then
+            Using bls As New LinearGradientBrush(wRctBk, clrBack, clrBack2, StyleValue(clsStyles, Function(s) s.BackColorMode, LinearGradientMode.Horizontal))
+                m_g.FillRectangle(bls, wRctBk)
+            End Using
+        ElseIf Not clrBack.IsEmpty Then
+            Using bls As New SolidBrush(clrBack)
+                m_g.FillRectangle(bls, wRctBk)
+            End Using
+        End If
+
+        '背景イメージ
+        If wCell IsNot Nothing AndAlso wCell.BackImage IsNot Nothing Then
+            wImg = wCell.BackImage
+            Dim enmLayout As ImageLayout = StyleValue(clsStyles, Function(s) s.BackImgLayout, ImageLayout.None)
+            wRctFr = New RectangleF(wRctBk.Location, wImg.Size)
+            If enmLayout = ImageLayout.Tile OrElse enmLayout = ImageLayout.Stretch Then
+                wRctFr = wRctBk
+            ElseIf enmLayout = ImageLayout.Center Then
+                wRctFr = GetAlignRect(wImg.Size, wRctBk, ContentAlignment.MiddleCenter)
+            ElseIf enmLayout = ImageLayout.Zoom Then
+                wRatio = Math.Min(wRctBk.Width / wImg.Width, wRctBk.Height / wImg.Height)
+                wRctFr = GetAlignRect(New SizeF(wImg.Width * wRatio, wImg.Height * wRatio), wRctBk, ContentAlignment.MiddleCenter)
+            End If
+            If enmLayout = ImageLayout.Tile Then
+                Using bls As New TextureBrush(wImg)
+                    bls.TranslateTransform(wRctBk.X, wRctBk.Y)
+                    m_g.FillRectangle(bls, wRctBk)
+                End Using
+            Else
+                m_g.DrawImage(wImg, wRctFr)
+            End If
+            If StyleValue(clsStyles, Function(s) s.BackImgBorder, False) Then
+                Dim clrFrame As Color = StyleValue(clsStyles, Function(s) s.BackImgBorderColor, Color.Empty)
+                Using pen As New Pen(If(clrFrame.IsEmpty, Color.LightGray, clrFrame))
+                    m_g.DrawRectangle(pen, wRctFr.X, wRctFr.Y, wRctFr.Width - 1, wRctFr.Height - 1)
+                End Using
+            End If
+        End If
+
+        'グラフ（数値のテキストのみ）
+        wS = String.Empty
+        If wCell IsNot Nothing Then wS = wCell.DataText
+        Dim clrGraph As Color = StyleValue(clsStyles, Function(s) s.GraphColor, Color.Empty)
+        Dim dblValue As Double
+        If Not clrGraph.IsEmpty AndAlso Double.TryParse(wS, dblValue) Then
+            DrawGraph(clrGraph, wS, StyleValue(clsStyles, Function(s) s.GraphDirection, enmGraphDirection.LeftToRight), wRctBk)
+        End If
+
+        '入力コントロール（常に描画、又はアクティブセルのみ）
+        wRct = New RectangleF(wRctBk.X + m_clsCells.Padding.Left, wRctBk.Y + m_clsCells.Padding.Top, _
+                              wRctBk.Width - m_clsCells.Padding.Horizontal, wRctBk.Height - m_clsCells.Padding.Vertical)
+        wInpTp = enmInputControlType.None
+        If Not blnHead Then wInpTp = StyleValue(clsStyles, Function(s) s.InputControlType, enmInputControlType.None)
+        wInpDr = blnActive OrElse StyleValue(clsStyles, Function(s) s.InputControlAllWaysDraw, False)
+        If wInpDr Then
+            Select Case wInpTp
+                Case enmInputControlType.CheckBox, enmInputControlType.CheckBoxEx
+                    wRctCtl = Rectangle.Round(GetAlignRect(New SizeF(13, 13), wRct, If(wInpTp = enmInputControlType.CheckBox, ContentAlignment.MiddleCenter, ContentAlignment.MiddleLeft)))
+                    ControlPaint.DrawCheckBox(m_g, wRctCtl, If(wCell IsNot Nothing AndAlso TypeOf wCell.DataValue Is Boolean AndAlso CBool(wCell.DataValue), ButtonState.Checked, ButtonState.Normal))
+                    wRct = New RectangleF(wRct.X + 15, wRct.Y, wRct.Width - 15, wRct.Height)
+                Case enmInputControlType.PullDownList, enmInputControlType.DateTimePicker, enmInputControlType.NumericUpDown
+                    wRctCtl = New Rectangle(CInt(wRctBk.Right) - 17, CInt(wRctBk.Y), 16, CInt(wRctBk.Height) - 1)
+                    wRct.Width -= 16
+                    If wInpTp = enmInputControlType.NumericUpDown Then
+                        ControlPaint.DrawScrollButton(m_g, wRctCtl.X, wRctCtl.Y, wRctCtl.Width, wRctCtl.Height \ 2, ScrollButton.Up, ButtonState.Normal)
+                        ControlPaint.DrawScrollButton(m_g, wRctCtl.X, wRctCtl.Y + wRctCtl.Height \ 2, wRctCtl.Width, wRctCtl.Height - wRctCtl.Height \ 2, ScrollButton.Down, ButtonState.Normal)
+                    Else
+                        ControlPaint.DrawComboButton(m_g, wRctCtl, ButtonState.Normal)
+                    End If
+                Case enmInputControlType.Button
+                    ControlPaint.DrawButton(m_g, Rectangle.Round(wRctBk), ButtonState.Normal)
+            End Select
+        End If
+
+        '前景イメージとテキスト（回り込み補正）
+        wTxtA = StyleValue(clsStyles, Function(s) s.TextAlign, CType(0, ContentAlignment))
+        wImgA = StyleValue(clsStyles, Function(s) s.ImageAlign, CType(0, ContentAlignment))
+        wWrap = StyleValue(clsStyles, Function(s) s.ForeTxtImgWrap, enmTextImageWrap.MostText)
+        wImg = Nothing
+        If wCell IsNot Nothing Then wImg = wCell.ForeImage
+        If wImg IsNot Nothing Then
+            wRctFr = GetAlignRect(wImg.Size, wRct, wImgA)
+            If wS <> String.Empty AndAlso wWrap = enmTextImageWrap.MostImage Then
+                'イメージを優先し、テキストはイメージの脇の残り領域へ
+                wRct = GetRestRect(wRct, wRctFr, wImgA)
+            ElseIf wS <> String.Empty AndAlso wWrap = enmTextImageWrap.MostText Then
+                'テキストを優先し、イメージはテキストの脇の残り領域へ
+                wRctFr = GetAlignRect(wImg.Size, GetRestRect(wRct, GetAlignRect(m_g.MeasureString(wS, Me.Font), wRct, wTxtA), wTxtA), wImgA)
+            End If
+            m_g.DrawImage(wImg, wRctFr)
+        End If
+        Using blsFore As New SolidBrush(If(blnSelected, m_blsSelectedCellForeColor.Color, StyleValue(clsStyles, Function(s) s.ForeColor, Color.Empty)))
+            wSf.Alignment = GetAlignment(wTxtA, False)
+            wSf.LineAlignment = GetAlignment(wTxtA, True)
+            m_g.DrawString(wS, Me.Font, blsFore, wRct, wSf)
+            If m_blnDebugMode Then
+                wSf.Alignment = StringAlignment.Far
+                wSf.LineAlignment = StringAlignment.Far
+                m_g.DrawString(String.Format("({0},{1})", intRow, intCol), Me.Font, blsFore, wRctBk, wSf)
+            End If
+        End Using
+
+        '境界線とアクティブセル枠
+        m_g.DrawLine(penRight, wRctBk.Right - 1, wRctBk.Top, wRctBk.Right - 1, wRctBk.Bottom - 1)
+        m_g.DrawLine(penUnder, wRctBk.Left, wRctBk.Bottom - 1, wRctBk.Right - 1, wRctBk.Bottom - 1)
+        If blnActive AndAlso (m_enmActiveCellDraw = enmActiveCellDraw.Always OrElse (m_enmActiveCellDraw = enmActiveCellDraw.WithFocus AndAlso Me.Focused)) Then
+            m_g.DrawRectangle(m_penSelectedCell, wRctBk.X + 1, wRctBk.Y + 1, wRctBk.Width - 3, wRctBk.Height - 3)
+        End If
+        m_g.Restore(stt)
+    End Sub
+
+    ''' <summary>
+    ''' CellStyleOrderの名前の順（Cell,Row,Col,Def）にセル・行・列のスタイルと規定スタイルを返します。
+    ''' </summary>
+    Private Function GetStyles(ByVal clsCell As CellData, ByVal intRow As Integer, ByVal intCol As Integer) As Style()
+        Dim lstStyles As New List(Of Style)
+        For Each strKind As String In m_enmCellStyleOrder.ToString().Split("_"c)
+            Select Case strKind
+                Case "Cell"
+                    If clsCell IsNot Nothing Then lstStyles.Add(clsCell.Style)
+                Case "Row"
+                    If m_clsRows.Rows2(intRow) IsNot Nothing Then lstStyles.Add(m_clsRows.Rows2(intRow).Style)
+                Case "Col"
+                    If m_clsCols.Cols2(intCol) IsNot Nothing Then lstStyles.Add(m_clsCols.Cols2(intCol).Style)
+                Case Else
+                    lstStyles.Add(m_clsDefaultStyle)
+            End Select
+        Next
+        Return lstStyles.ToArray()
+    End Function
+
+    ''' <summary>
+    ''' 優先順のスタイルから、初期値（objUnset）以外が設定されている最初の値を返します。
+    ''' </summary>
+    Private Function StyleValue(Of T)(ByVal clsStyles() As Style, ByVal fncGet As Func(Of Style, T), ByVal objUnset As T) As T
+        For Each clsStyle As Style In clsStyles
+            If clsStyle IsNot Nothing AndAlso Not Object.Equals(fncGet(clsStyle), objUnset) Then Return fncGet(clsStyle)
+        Next
+        Return objUnset
+    End Function
+
+    ''' <summary>
+    ''' 可視の行（blnRow=True）又は列のintFrom～intToの高さ・幅の合計を返します。
+    ''' </summary>
+    Private Function GetSpanSize(ByVal blnRow As Boolean, ByVal intFrom As Integer, ByVal intTo As Integer) As Integer
+        Dim intSize As Integer = 0
+        For i As Integer = intFrom To intTo
+            If blnRow Then
+                If m_clsRows.Rows2(i) Is Nothing OrElse m_clsRows.Rows2(i).Visible Then intSize += GetRowHeight(i)
+            Else
+                If m_clsCols.Cols2(i) Is Nothing OrElse m_clsCols.Cols2(i).Visible Then intSize += GetColWidth(i)
+            End If
+        Next
+        Return intSize
+    End Function
+
+    ''' <summary>
+    ''' ContentAlignmentの横位置（blnVertical=Falseの時）又は縦位置を返します。Near=0,Center=1,Far=2。
+    ''' </summary>
+    Private Function GetAlignment(ByVal enmAlign As ContentAlignment, ByVal blnVertical As Boolean) As StringAlignment
+        If (enmAlign And If(blnVertical, &H700, &H444)) <> 0 Then Return StringAlignment.Far
+        If (enmAlign And If(blnVertical, &H70, &H222)) <> 0 Then Return StringAlignment.Center
+        Return StringAlignment.Near
+    End Function
+
+    ''' <summary>
+    ''' rctの中でenmAlignの位置に置いたszの大きさの領域を返します。
+    ''' </summary>
+    Private Function GetAlignRect(ByVal sz As SizeF, ByVal rct As RectangleF, ByVal enmAlign As ContentAlignment) As RectangleF
+        Return New RectangleF(rct.X + (rct.Width - sz.Width) * GetAlignment(enmAlign, False) / 2, _
+                              rct.Y + (rct.Height - sz.Height) * GetAlignment(enmAlign, True) / 2, sz.Width, sz.Height)
+    End Function
+
+    ''' <summary>
+    ''' rctのうち、enmAlignで置かれたrctUsedの脇（右寄せ時は左側、それ以外は右側）の残り領域を返します。
+    ''' </summary>
+    Private Function GetRestRect(ByVal rct As RectangleF, ByVal rctUsed As RectangleF, ByVal enmAlign As ContentAlignment) As RectangleF
+        If GetAlignment(enmAlign, False) = StringAlignment.Far Then
+            Return New RectangleF(rct.X, rct.Y, Math.Max(0, rctUsed.X - rct.X), rct.Height)
+        End If
+        Return New RectangleF(rctUsed.Right, rct.Y, Math.Max(0, rct.Right - rctUsed.Right), rct.Height)
+    End Function
     Private Sub ScrollBarAutoVisible()
         If m_blnScrollBar = False Then
             With Me

@@ -70,7 +70,7 @@ Partial Public Class FlickGrid
             '配列をずらす
             m_clsRows.MaxIndex = objDataTable.Rows.Count
             m_clsCols.MaxIndex = objDataTable.Columns.Count
-            ' Only row 0 and column 0 are headers in this branch.
+            ' Only row 0 and column 0 are headers.
             m_clsRows.HeaderBottomRowIndex = 0
             Me.suspendLayout2()
             m_clsCols.HeaderRightColIndex = 0
@@ -150,8 +150,8 @@ Partial Public Class FlickGrid
                     ' Starts at one column; the property or field branch below widens it once
                     ' the member list is known.
                     m_clsCols.MaxIndex = 1
-                    m_clsRows.HeaderBottomRowIndex = 1
-                    m_clsCols.HeaderRightColIndex = 1
+                    m_clsRows.HeaderBottomRowIndex = 0
+                    m_clsCols.HeaderRightColIndex = 0
 
                     ' The first element alone decides the layout for every element. Value
                     ' types and String get a single value column, headed by the type name,

@@ -424,6 +424,21 @@ Partial Public Class FlickGrid
 
 
         ''' <summary>
+        ''' セル境界線は灰色、見出し境界線は無指定(セル境界線色を適用)で生成します。
+        ''' </summary>
+        Public Sub New(ByVal OwnerGrid As FlickGrid)
+            m_clsOwnerGrid = OwnerGrid
+            m_penBorderColorVertical = New System.Drawing.Pen(System.Drawing.Color.Gray)
+            m_penBorderColorHorizontal = New System.Drawing.Pen(System.Drawing.Color.Gray)
+            m_penBorderColorVerticalHead = New System.Drawing.Pen(System.Drawing.Color.Empty)
+            m_penBorderColorHorizontalHead = New System.Drawing.Pen(System.Drawing.Color.Empty)
+            m_padPadding = New System.Windows.Forms.Padding(2)
+            m_padGraphPadding = New System.Windows.Forms.Padding(2)
+            m_dicCells = New SortedDictionary(Of Address, CellData)
+        End Sub
+
+
+        ''' <summary>
         ''' 解放します。
         ''' </summary>
         Public Sub Dispose() Implements IDisposable.Dispose

@@ -39,6 +39,55 @@ Partial Public Class FlickGrid
         ''' <summary>ボタンが表示されます</summary>
         Button
     End Enum
+
+    Public Enum enmTextImageWrap As Integer
+        ''' <summary>回り込み補正無し（テキスト、イメージともAlignどおり）</summary>
+        None
+        ''' <summary>テキストを優先して配置し、イメージを残りの領域に配置</summary>
+        MostText
+        ''' <summary>イメージを優先して配置し、テキストを残りの領域に配置</summary>
+        MostImage
+    End Enum
+
+    Public Enum enmStyleOrder As Integer
+        ''' <summary>セル→列→行→規定値</summary>
+        Cell_Col_Row_Def
+        ''' <summary>セル→行→列→規定値</summary>
+        Cell_Row_Col_Def
+        ''' <summary>行→列→セル→規定値</summary>
+        Row_Col_Cell_Def
+        ''' <summary>行→セル→列→規定値</summary>
+        Row_Cell_Col_Def
+        ''' <summary>列→行→セル→規定値</summary>
+        Col_Row_Cell_Def
+        ''' <summary>列→セル→行→規定値</summary>
+        Col_Cell_Row_Def
+    End Enum
+#End Region
+
+#Region "SelectedMode"
+    Public Enum enmSelectedMode As Integer
+        ''' <summary>セルを選択しない</summary>
+        None
+        ''' <summary>単一セル選択</summary>
+        SingleCell
+        ''' <summary>範囲セル選択</summary>
+        RangeCell
+        ''' <summary>複数セル選択</summary>
+        MultiCell
+        ''' <summary>単一行選択</summary>
+        SingleRow
+        ''' <summary>範囲行選択</summary>
+        RangeRow
+        ''' <summary>複数行選択</summary>
+        MultiRow
+        ''' <summary>単一列選択</summary>
+        SingleCol
+        ''' <summary>範囲列選択</summary>
+        RangeCol
+        ''' <summary>複数列選択</summary>
+        MultiCol
+    End Enum
 #End Region
 
 #Region "ActiveCellDraw"
@@ -154,8 +203,9 @@ Partial Public Class FlickGrid
         Public ReadOnly Property Visible() As Boolean
             Get
                 ' Both row and column visibility are evaluated; a hidden row or a hidden column
-                ' hides the cell.
-                Return m_clsOwnerGrid.Rows.Rows2(Me.m_intRow).Visible And m_clsOwnerGrid.Cols.Cols2(Me.m_intCol).Visible
+                ' hides the cell. A row or column without settings is visible.
+                Return (m_clsOwnerGrid.Rows.Rows2(Me.m_intRow) Is Nothing OrElse m_clsOwnerGrid.Rows.Rows2(Me.m_intRow).Visible) And _
+                       (m_clsOwnerGrid.Cols.Cols2(Me.m_intCol) Is Nothing OrElse m_clsOwnerGrid.Cols.Cols2(Me.m_intCol).Visible)
             End Get
         End Property
 

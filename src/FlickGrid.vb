@@ -58,6 +58,7 @@ Partial Public Class FlickGrid
 #End Region '############################################################################
 
     Dim m_enmEditorStatus As enmEditorStatus
+    Dim m_ctlEditor As Control
     Dim m_blnLostFocus As Boolean
     Dim timerDelegate As TimerCallback = New TimerCallback(AddressOf ThTimer_Tick)
     Dim ThTimer As System.Threading.Timer = Nothing

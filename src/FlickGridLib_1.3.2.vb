@@ -349,7 +349,7 @@ Partial Public Class FlickGrid
                         ' Trimming runs only when AutoAddMaxIndex is nonzero and MaxIndex exceeds
                         ' it. After adding at the top, the far end is cut.
                         arg = New FlickGridEventArgs(1, 0, Nothing, Nothing, FlickGridEventArgs.enmEventType.AutoRemoveBegin)
-                        RaiseEvent CellAutoAdd(Me, arg)
+                        RaiseEvent CellAutoRemove(Me, arg)
 
                         If arg.Cancel = True Then
                             'MEMO: AutoRemoveをキャンセルしただけで、ドラッグスクロールまでキャンセルすると 
@@ -375,8 +375,8 @@ Partial Public Class FlickGrid
                     End If
                 Next
 
-                ' Rows are appended when MostIndex(True) equals the last visible row.
-                If m_clsRows.MostIndex(True) = lastRowAutoIndex Then
+                ' Rows are appended when LeastIndex(True) equals the last visible row.
+                If m_clsRows.LeastIndex(True) = lastRowAutoIndex Then
 
                     arg = New FlickGridEventArgs(1, 0, Nothing, Nothing, FlickGridEventArgs.enmEventType.AutoAddBegin)
                     RaiseEvent CellAutoAdd(Me, arg)
@@ -394,7 +394,7 @@ Partial Public Class FlickGrid
                             m_clsRows.MaxIndex > m_clsRows.AutoAddMaxIndex Then
 
                         arg = New FlickGridEventArgs(-1, 0, Nothing, Nothing, FlickGridEventArgs.enmEventType.AutoRemoveBegin)
-                        RaiseEvent CellAutoAdd(Me, arg)
+                        RaiseEvent CellAutoRemove(Me, arg)
 
                         If arg.Cancel = True Then
                             'MEMO: AutoRemoveをキャンセルしただけで、ドラッグスクロールまでキャンセルすると 
@@ -455,7 +455,7 @@ Partial Public Class FlickGrid
                         m_clsCols.MaxIndex > m_clsCols.AutoAddMaxIndex Then
 
                         arg = New FlickGridEventArgs(0, 1, Nothing, Nothing, FlickGridEventArgs.enmEventType.AutoRemoveBegin)
-                        RaiseEvent CellAutoAdd(Me, arg)
+                        RaiseEvent CellAutoRemove(Me, arg)
 
                         If arg.Cancel = True Then
                             'MEMO: AutoRemoveをキャンセルしただけで、ドラッグスクロールまでキャンセルすると 
@@ -479,7 +479,7 @@ Partial Public Class FlickGrid
                     End If
                 Next
 
-                If m_clsCols.MostIndex(True) = lastColAutoIndex Then
+                If m_clsCols.LeastIndex(True) = lastColAutoIndex Then
 
                     arg = New FlickGridEventArgs(0, 1, Nothing, Nothing, FlickGridEventArgs.enmEventType.AutoAddBegin)
                     RaiseEvent CellAutoAdd(Me, arg)
@@ -498,7 +498,7 @@ Partial Public Class FlickGrid
                             m_clsCols.MaxIndex > m_clsCols.AutoAddMaxIndex Then
 
                         arg = New FlickGridEventArgs(0, -1, Nothing, Nothing, FlickGridEventArgs.enmEventType.AutoRemoveBegin)
-                        RaiseEvent CellAutoAdd(Me, arg)
+                        RaiseEvent CellAutoRemove(Me, arg)
                         If arg.Cancel = True Then
                             'MEMO: AutoRemoveをキャンセルしただけで、ドラッグスクロールまでキャンセルすると 
                             '行が追加された後でスクロールできなくなると、考えられる。
@@ -531,10 +531,14 @@ Partial Public Class FlickGrid
 
         If m_g Is Nothing OrElse Me.Width < 1 OrElse Me.Height < 0 OrElse Me.Visible = False Then Exit Sub
         suspendLayout2()
+        If m_blnScrollBar Then ScrollBarAutoVisible()
 
         ' With no rows or no columns, only the background is filled.
         If m_clsCols.MaxIndex = -1 OrElse m_clsRows.MaxIndex = -1 Then
+            m_g.ResetClip()
             m_g.FillRectangle(m_GridBackColor, Me.ClientRectangle)
+            ResumeLayout2(False)
+            Refresh()
             Exit Sub
         End If
 
