@@ -455,7 +455,7 @@ Partial Public Class FlickGrid
             If m_blnStartedTextEditorWithSingleClick _
                 OrElse (m_blnStartedTextEditorWithSingleClick = False AndAlso e.Clicks > 1) Then
                 m_enmEditorStatus = enmEditorStatus.BeginEdit
-                BeginEditor()
+                BeginEditor(intMouceRow, intMouseCol)
             End If
         End If
 
@@ -469,24 +469,23 @@ Partial Public Class FlickGrid
 
     End Sub
     ''' <summary>
-    ''' BeginEdit時、アクティブセルの入力コントロールの種類（スタイルの優先順で解決）に応じた入力コントロールを
-    ''' セル上に表示し、Editingとします。チェックボックスはコントロールを表示せずBoolean値を反転します。
-    ''' 見出しセル、None、Buttonは編集しません。
+    ''' BeginEdit時、クリックしたセルがアクティブセルなら、その入力コントロールの種類（スタイルの優先順で解決）に
+    ''' 応じた入力コントロールをセル上に表示し、Editingとします。チェックボックスはコントロールを表示せず
+    ''' Boolean値を反転します。見出しセル、None、Buttonは編集しません。
     ''' </summary>
-    Private Sub BeginEditor()
-        Dim intRow As Integer = m_adrActiveCell.Row
-        Dim intCol As Integer = m_adrActiveCell.Col
+    Private Sub BeginEditor(ByVal intRow As Integer, ByVal intCol As Integer)
         EndEditor(True)
         m_enmEditorStatus = enmEditorStatus.None
-        If intRow <= m_clsRows.HeaderBottomRowIndex OrElse intCol <= m_clsCols.HeaderRightColIndex OrElse intRow < 0 OrElse intCol < 0 Then Exit Sub
-        wCell = m_clsCells(intRow, intCol)
-        Dim clsStyles() As Style = GetStyles(wCell, intRow, intCol)
+        If intRow <> m_adrActiveCell.Row OrElse intCol <> m_adrActiveCell.Col OrElse _
+           intRow <= m_clsRows.HeaderBottomRowIndex OrElse intCol <= m_clsCols.HeaderRightColIndex Then Exit Sub
+        Dim clsCell As CellData = m_clsCells(intRow, intCol)
+        Dim clsStyles() As Style = GetStyles(clsCell, intRow, intCol)
         Select Case StyleValue(clsStyles, Function(s) s.InputControlType, enmInputControlType.None)
             Case enmInputControlType.CheckBox, enmInputControlType.CheckBoxEx
-                wCell.DataValue = Not (TypeOf wCell.DataValue Is Boolean AndAlso CBool(wCell.DataValue))
+                clsCell.DataValue = Not (TypeOf clsCell.DataValue Is Boolean AndAlso CBool(clsCell.DataValue))
                 Exit Sub
             Case enmInputControlType.Text
-                m_ctlEditor = New TextBox With {.BorderStyle = BorderStyle.None, .Text = wCell.DataText}
+                m_ctlEditor = New TextBox With {.BorderStyle = BorderStyle.None, .Text = clsCell.DataText}
             Case enmInputControlType.PullDownList
                 Dim clsPullDownList As PullDownList = StyleValue(clsStyles, Function(s) s.PullDownList, Nothing)
                 Dim cmbEditor As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList}
@@ -498,15 +497,15 @@ Partial Public Class FlickGrid
                 m_ctlEditor = cmbEditor
             Case enmInputControlType.DateTimePicker
                 m_ctlEditor = New DateTimePicker
-                If TypeOf wCell.DataValue Is Date Then CType(m_ctlEditor, DateTimePicker).Value = CDate(wCell.DataValue)
+                If TypeOf clsCell.DataValue Is Date Then CType(m_ctlEditor, DateTimePicker).Value = CDate(clsCell.DataValue)
             Case enmInputControlType.NumericUpDown
                 m_ctlEditor = New NumericUpDown With {.BorderStyle = BorderStyle.None, .Minimum = Decimal.MinValue, .Maximum = Decimal.MaxValue}
-                If IsNumeric(wCell.DataValue) Then CType(m_ctlEditor, NumericUpDown).Value = CDec(wCell.DataValue)
+                If IsNumeric(clsCell.DataValue) Then CType(m_ctlEditor, NumericUpDown).Value = CDec(clsCell.DataValue)
             Case Else
                 Exit Sub
         End Select
         '編集するセルはTagに保持
-        m_ctlEditor.Tag = wCell
+        m_ctlEditor.Tag = clsCell
         m_ctlEditor.Font = Me.Font
         m_ctlEditor.Bounds = New Rectangle(m_clsCols.HeaderWidth + m_intAdjustX + GetSpanSize(False, m_clsCols.MostIndex2, intCol - 1), _
                                            m_clsRows.HeaderHeight + m_intAdjustY + GetSpanSize(True, m_clsRows.MostIndex2, intRow - 1), _
@@ -515,7 +514,7 @@ Partial Public Class FlickGrid
         AddHandler m_ctlEditor.Leave, AddressOf Editor_Leave
         Me.Controls.Add(m_ctlEditor)
         m_ctlEditor.BringToFront()
-        If TypeOf m_ctlEditor Is ComboBox AndAlso wCell.DataValue IsNot Nothing Then CType(m_ctlEditor, ComboBox).SelectedValue = wCell.DataValue
+        If TypeOf m_ctlEditor Is ComboBox AndAlso clsCell.DataValue IsNot Nothing Then CType(m_ctlEditor, ComboBox).SelectedValue = clsCell.DataValue
         m_enmEditorStatus = enmEditorStatus.Editing
         m_ctlEditor.Focus()
     End Sub
@@ -528,18 +527,18 @@ Partial Public Class FlickGrid
         Dim ctlEditor As Control = m_ctlEditor
         m_ctlEditor = Nothing
         If blnCommit Then
-            wCell = CType(ctlEditor.Tag, CellData)
+            Dim clsCell As CellData = CType(ctlEditor.Tag, CellData)
             If TypeOf ctlEditor Is ComboBox Then
                 Dim objItem As Object = CType(ctlEditor, ComboBox).SelectedItem
                 If TypeOf objItem Is DataRowView Then objItem = CType(objItem, DataRowView).Row
-                wCell.DataValue = CType(ctlEditor, ComboBox).SelectedValue
-                If Object.Equals(wCell.DataValue, CType(ctlEditor, ComboBox).SelectedValue) Then wCell.DataItem = objItem
+                clsCell.DataValue = CType(ctlEditor, ComboBox).SelectedValue
+                If Object.Equals(clsCell.DataValue, CType(ctlEditor, ComboBox).SelectedValue) Then clsCell.DataItem = objItem
             ElseIf TypeOf ctlEditor Is DateTimePicker Then
-                wCell.DataValue = CType(ctlEditor, DateTimePicker).Value
+                clsCell.DataValue = CType(ctlEditor, DateTimePicker).Value
             ElseIf TypeOf ctlEditor Is NumericUpDown Then
-                wCell.DataValue = CType(ctlEditor, NumericUpDown).Value
-            ElseIf ctlEditor.Text <> wCell.DataText Then
-                wCell.DataValue = ctlEditor.Text
+                clsCell.DataValue = CType(ctlEditor, NumericUpDown).Value
+            ElseIf ctlEditor.Text <> clsCell.DataText Then
+                clsCell.DataValue = ctlEditor.Text
             End If
         End If
         Me.Controls.Remove(ctlEditor)

@@ -184,7 +184,7 @@ Partial Public Class FlickGrid
                                 ' Indexed properties take parameters and cannot be read
                                 ' without an index, so only parameterless properties become
                                 ' columns.
-                                If clsBasePropertyInfo.GetAccessors()(0).GetParameters().Length = 0 Then
+                                If clsBasePropertyInfo.CanRead AndAlso clsBasePropertyInfo.GetIndexParameters().Length = 0 Then
                                     lstUsePropertyInfo.Add(clsBasePropertyInfo)
                                 End If
                             Next

@@ -39,9 +39,9 @@ Public Class TestGrid
     Public Function Editor() As Control
         Return Controls.Cast(Of Control).FirstOrDefault(Function(c) Not TypeOf c Is ScrollBar AndAlso Not TypeOf c Is Label)
     End Function
-    ''' <summary>入力コントロールへ利用者のキーを渡します。</summary>
-    Public Shared Sub PressKey(ctl As Control, k As Keys)
-        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(ctl, {New KeyEventArgs(k)})
+    ''' <summary>子コントロール（入力コントロール、スクロールバー）へ利用者の操作をOn～メソッドで渡します。</summary>
+    Public Shared Sub Raise(ctl As Control, strMethod As String, e As EventArgs)
+        ctl.GetType().GetMethod(strMethod, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(ctl, {e})
     End Sub
 End Class
 

@@ -1,0 +1,118 @@
+''' <summary>
+''' 描画：グリッドが表示する画像（BackgroundImage）の点で確かめます。行は20px、列は50px（規定値）。
+''' </summary>
+Public Class DrawTests
+    Inherits GridTest
+
+    Private ReadOnly White As Integer = Color.White.ToArgb()
+    Private ReadOnly Red As Integer = Color.Red.ToArgb()
+
+    Public Sub New()
+        g.Rows.MaxIndex = 3
+        g.Cols.MaxIndex = 2
+    End Sub
+
+    <Fact>
+    Public Sub CellsShowStyleSelectionAndGridBackColor()
+        g.SelectedMode = FlickGrid.FlickGrid.enmSelectedMode.SingleCell
+        g.Cells(1, 1).StyleNew.BackColor = Color.Red
+        g.Down(125, 50)
+        Assert.Equal(Red, g.Pixel(75, 30))
+        Assert.Equal(Color.Navy.ToArgb(), g.Pixel(120, 50))
+        Assert.Equal(White, g.Pixel(25, 10))
+        Assert.Equal(Color.DarkGray.ToArgb(), g.Pixel(25, 90))
+        Assert.Equal(Color.DarkGray.ToArgb(), g.Pixel(200, 10))
+        Assert.Equal(Color.Gray.ToArgb(), g.Pixel(49, 10))
+        Assert.Equal(Color.Gray.ToArgb(), g.Pixel(25, 19))
+    End Sub
+
+    <Fact>
+    Public Sub StylesApplyInCellStyleOrderThenDefault()
+        g.Cells(1, 1).StyleNew.BackColor = Color.Red
+        g.Cols.Cols(1).StyleNew.BackColor = Color.Blue
+        g.Rows.Rows(1).StyleNew.BackColor = Color.Lime
+        Assert.Equal(Red, g.Pixel(75, 30))
+        g.CellStyleOrder = FlickGrid.FlickGrid.enmStyleOrder.Col_Cell_Row_Def
+        Assert.Equal(Color.Blue.ToArgb(), g.Pixel(75, 30))
+        g.CellStyleOrder = FlickGrid.FlickGrid.enmStyleOrder.Row_Col_Cell_Def
+        Assert.Equal(Color.Lime.ToArgb(), g.Pixel(75, 30))
+        g.DefaultStyle.BackColor = Color.Yellow
+        Assert.Equal(Color.Yellow.ToArgb(), g.Pixel(125, 70))
+    End Sub
+
+    <Fact>
+    Public Sub HeadersAreNeverSelectedAndUseHeadBorderColor()
+        g.Rows.HeaderBottomRowIndex = 0
+        g.SelectedMode = FlickGrid.FlickGrid.enmSelectedMode.SingleCol
+        g.Cells.HeadBorderUnderColor = Color.Red
+        g.Down(75, 10)
+        Assert.Equal(White, g.Pixel(75, 10))
+        Assert.Equal(Color.Navy.ToArgb(), g.Pixel(75, 50))
+        Assert.Equal(Red, g.Pixel(75, 19))
+        Assert.Equal(Color.Gray.ToArgb(), g.Pixel(75, 39))
+    End Sub
+
+    <Fact>
+    Public Sub HiddenRowTakesNoSpace()
+        g.Rows.Rows(2).StyleNew.BackColor = Color.Red
+        g.Rows.Rows(1).Visible = False
+        Assert.Equal(Red, g.Pixel(25, 30))
+        Assert.Equal(White, g.Pixel(25, 50))
+        Assert.Equal(Color.DarkGray.ToArgb(), g.Pixel(25, 70))
+    End Sub
+
+    <Fact>
+    Public Sub MergeIsDrawnOverItsSpanEvenWhenItsTopIsScrolledOut()
+        g.Cells(1, 1).StyleNew.BackColor = Color.Red
+        g.AddMergeFromTo(1, 1, 2, 2)
+        Assert.Equal(Red, g.Pixel(99, 30))
+        Assert.Equal(Red, g.Pixel(75, 39))
+        Assert.Equal(Red, g.Pixel(140, 55))
+        Assert.Equal(Color.Gray.ToArgb(), g.Pixel(149, 45))
+        g.Rows.MostIndex = 2
+        Assert.Equal(Red, g.Pixel(75, 10))
+        Assert.Equal(Color.Gray.ToArgb(), g.Pixel(75, 19))
+    End Sub
+
+    <Fact>
+    Public Sub NumericTextDrawsAGraphBarAndOtherTextNone()
+        g.Cols.Cols(1).StyleNew.GraphColor = Color.Red
+        g(1, 1) = 100
+        g(2, 1) = "abc"
+        Assert.NotEqual(White, g.Pixel(90, 30))
+        Assert.Equal(White, g.Pixel(90, 50))
+    End Sub
+
+    <Fact>
+    Public Sub CheckBoxShowsTheCellsBooleanValue()
+        With g.Cols.Cols(1).StyleNew
+            .InputControlType = FlickGrid.FlickGrid.enmInputControlType.CheckBox
+            .InputControlAllWaysDraw = True
+        End With
+        g(1, 1) = True
+        g(2, 1) = False
+        Dim lstChecked = Enumerable.Range(70, 10).Select(Function(x) g.Pixel(x, 30)).ToList()
+        Dim lstUnchecked = Enumerable.Range(70, 10).Select(Function(x) g.Pixel(x, 50)).ToList()
+        Assert.NotEqual(lstUnchecked, lstChecked)
+        Assert.Contains(Enumerable.Range(60, 30).Select(Function(x) g.Pixel(x, 50)), Function(c) c <> White)
+    End Sub
+
+    <Fact>
+    Public Sub EmptiedGridShowsBackColorAndDrawsAgain()
+        g.Rows.MaxIndex = -1
+        Assert.Equal(Color.DarkGray.ToArgb(), g.Pixel(25, 10))
+        g.Rows.MaxIndex = 4
+        Assert.Equal(White, g.Pixel(25, 10))
+    End Sub
+
+    <Fact>
+    Public Sub VerticalScrollBarAppearsWhenRowsOutgrowTheHeight()
+        g.ScrollBar = True
+        Dim vsbRows As VScrollBar = g.Controls.OfType(Of VScrollBar)().Single()
+        Assert.False(vsbRows.Visible)
+        g.Rows.MaxIndex = 20
+        Assert.True(vsbRows.Visible)
+        g.Rows.MaxIndex = 5
+        Assert.False(vsbRows.Visible)
+    End Sub
+End Class
