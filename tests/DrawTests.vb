@@ -75,6 +75,63 @@ Public Class DrawTests
     End Sub
 
     <Fact>
+    Public Sub BackgroundGradientAndImageFollowTheStyle()
+        With g.Cells(2, 1).StyleNew
+            .BackColor = Color.Red
+            .BackColor2 = Color.Blue
+        End With
+        Assert.True(Color.FromArgb(g.Pixel(52, 50)).R > 200)
+        Assert.True(Color.FromArgb(g.Pixel(97, 50)).B > 200)
+        Dim bmpBack As New Bitmap(10, 6)
+        Using grpBack = Graphics.FromImage(bmpBack)
+            grpBack.Clear(Color.Lime)
+        End Using
+        g.Cells(3, 1).BackImage = bmpBack
+        g.Cells(3, 1).StyleNew.BackImgLayout = ImageLayout.Center
+        Assert.Equal(Color.Lime.ToArgb(), g.Pixel(75, 70))
+        Assert.Equal(White, g.Pixel(60, 62))
+        g.Cells(3, 1).Style.BackImgBorder = True
+        Assert.Equal(Color.LightGray.ToArgb(), g.Pixel(70, 70))
+        g.Cells(3, 1).Style.BackImgLayout = ImageLayout.Stretch
+        Assert.Equal(Color.Lime.ToArgb(), g.Pixel(60, 62))
+    End Sub
+
+    <Fact>
+    Public Sub ActiveCellFrameAndDebugAddressFollowTheirSettings()
+        Dim fncBlack = Function(y As Integer) Enumerable.Range(101, 47).Count(Function(x) g.Pixel(x, y) = Color.Black.ToArgb())
+        g.ActiveCellAddress = New FlickGrid.FlickGrid.Address(1, 2)
+        Assert.Equal(0, fncBlack(21))
+        g.ActiveCellDraw = FlickGrid.FlickGrid.enmActiveCellDraw.Always
+        Assert.InRange(fncBlack(21), 10, 47)
+        Assert.Equal(0, Enumerable.Range(41, 17).Sum(fncBlack))
+        g.DebugMode = True
+        Assert.NotEqual(0, Enumerable.Range(41, 17).Sum(fncBlack))
+    End Sub
+
+    <Fact>
+    Public Sub ForeImageAndTextShareTheCellByWrap()
+        Dim bmpFore As New Bitmap(10, 10)
+        Using grpFore = Graphics.FromImage(bmpFore)
+            grpFore.Clear(Color.Lime)
+        End Using
+        g(1, 1) = "WW"
+        g.Cells(1, 1).ForeImage = bmpFore
+        With g.Cells(1, 1).StyleNew
+            .TextAlign = ContentAlignment.MiddleLeft
+            .ImageAlign = ContentAlignment.MiddleLeft
+            .ForeTxtImgWrap = FlickGrid.FlickGrid.enmTextImageWrap.None
+        End With
+        '画像の既定位置（左端、x52-61, y25-34）の緑の点の数
+        Dim fncLime = Function() (From x In Enumerable.Range(52, 10), y In Enumerable.Range(25, 10) Where g.Pixel(x, y) = Color.Lime.ToArgb()).Count()
+        Assert.InRange(fncLime(), 1, 99)
+        g.Cells(1, 1).Style.ForeTxtImgWrap = FlickGrid.FlickGrid.enmTextImageWrap.MostImage
+        Assert.Equal(100, fncLime())
+        g.Cells(1, 1).Style.ForeTxtImgWrap = FlickGrid.FlickGrid.enmTextImageWrap.MostText
+        Assert.Equal(0, fncLime())
+        Assert.Contains(Enumerable.Range(62, 36), Function(x) g.Pixel(x, 30) = Color.Lime.ToArgb())
+    End Sub
+
+    <Fact>
     Public Sub NumericTextDrawsAGraphBarAndOtherTextNone()
         g.Cols.Cols(1).StyleNew.GraphColor = Color.Red
         g(1, 1) = 100
