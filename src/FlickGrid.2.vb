@@ -296,6 +296,7 @@ Partial Public Class FlickGrid
         Dim NStartRowIndex As Integer = StartRowIndex
 
         Dim NColIndex As Integer
+        Dim NFoundRowIndex As Integer
         Dim Value As Object
         Dim DataTextMode As Boolean
         Dim UnMatchMode As Boolean
@@ -313,16 +314,18 @@ Partial Public Class FlickGrid
             If Not DataTextModes Is Nothing Then DataTextMode = DataTextModes(Idx)
             If Not UnMatchModes Is Nothing Then UnMatchMode = UnMatchModes(Idx)
 
-            ' Each column's search starts at the row the previous column's search returned. The
-            ' row returned is where the last column matched, at or after the earlier hits; the
-            ' columns need not all match in that one row.
-            NStartRowIndex = FindRow(NColIndex, Value, NStartRowIndex, DataTextMode, UnMatchMode)
+            ' Each column's search starts at the row the previous column's search returned. A
+            ' later column that matches further down starts the search again from that row, so
+            ' only a row where every column matches is returned.
+            NFoundRowIndex = FindRow(NColIndex, Value, NStartRowIndex, DataTextMode, UnMatchMode)
 
             'NOTE:この部分にEnumを入れたらだめ
-            If NStartRowIndex = -1 Then
+            If NFoundRowIndex = -1 Then
                 'ここが失敗なら、処理終了
                 Return -1
             End If
+            If Idx > 0 AndAlso NFoundRowIndex <> NStartRowIndex Then Idx = -1
+            NStartRowIndex = NFoundRowIndex
 
         Next
 
@@ -447,6 +450,7 @@ Partial Public Class FlickGrid
         Dim NStartColIndex As Integer = StartColIndex
 
         Dim NRowIndex As Integer
+        Dim NFoundColIndex As Integer
         Dim Value As Object
         Dim DataTextMode As Boolean
         Dim UnMatchMode As Boolean
@@ -464,13 +468,16 @@ Partial Public Class FlickGrid
             If Not DataTextModes Is Nothing Then DataTextMode = DataTextModes(Idx)
             If Not UnMatchModes Is Nothing Then UnMatchMode = UnMatchModes(Idx)
 
-            NStartColIndex = FindCol(NRowIndex, Value, NStartColIndex, DataTextMode, UnMatchMode)
+            ' A later row that matches further right starts the search again from that column.
+            NFoundColIndex = FindCol(NRowIndex, Value, NStartColIndex, DataTextMode, UnMatchMode)
 
             'NOTE:この部分にEnumを入れたらだめ
-            If NStartColIndex = -1 Then
+            If NFoundColIndex = -1 Then
                 'ここが失敗なら、処理終了
                 Return -1
             End If
+            If Idx > 0 AndAlso NFoundColIndex <> NStartColIndex Then Idx = -1
+            NStartColIndex = NFoundColIndex
 
         Next
 
@@ -1232,8 +1239,9 @@ Partial Public Class FlickGrid
                     '表示行インデックスの記録
                     RowCount = nR
 
-                    If nR = nR Then
-                        RowHeight = RowHeight - m_intAdjustY
+                    ' Only the current top row is shown short by the sub-row offset.
+                    If nR = m_clsRows.MostIndex2 Then
+                        RowHeight = RowHeight + m_intAdjustY
                     End If
 
                 End If
@@ -1293,6 +1301,11 @@ Partial Public Class FlickGrid
             If Ctrl = False Then
 
                 Select Case m_enmSelectedMode
+                    Case enmSelectedMode.None
+                        ' None moves both ways, as Ctrl+Home does.
+                        MoveSgnY = 1
+                        MoveSgnX = 1
+
                     Case enmSelectedMode.SingleCol, _
                          enmSelectedMode.RangeCol, _
                          enmSelectedMode.MultiCol
@@ -1313,6 +1326,11 @@ Partial Public Class FlickGrid
             If Ctrl = False Then
 
                 Select Case m_enmSelectedMode
+                    Case enmSelectedMode.None
+                        ' None moves both ways, as Ctrl+End does.
+                        MoveSgnY = (-1)
+                        MoveSgnX = (-1)
+
                     Case enmSelectedMode.SingleCol, _
                          enmSelectedMode.RangeCol, _
                          enmSelectedMode.MultiCol

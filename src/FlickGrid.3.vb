@@ -11,15 +11,18 @@ Partial Public Class FlickGrid
             Return
         End If
 
-        ' Column-header clicks are ignored in SingleRow and RangeRow modes, and row-header clicks
-        ' in SingleCol and RangeCol modes. Other modes fall through.
+        ' Column-header clicks are ignored in the Row modes, and row-header clicks in the Col
+        ' modes. SingleCell ignores every header click, and the Single modes the corner. Other
+        ' modes fall through.
         If intMouseRow <= m_clsRows.HeaderBottomRowIndex AndAlso intMouseCol > m_clsCols.HeaderRightColIndex AndAlso intMouseCol <= m_clsCols.MaxIndex Then
             'cell-head
             If m_enmSelectedMode = enmSelectedMode.SingleRow Then
                 Return
             ElseIf m_enmSelectedMode = enmSelectedMode.RangeRow Then
                 Return
-            ElseIf m_enmSelectedMode = enmSelectedMode.RangeRow Then
+            ElseIf m_enmSelectedMode = enmSelectedMode.MultiRow Then
+                Return
+            ElseIf m_enmSelectedMode = enmSelectedMode.SingleCell Then
                 Return
             End If
 
@@ -29,12 +32,14 @@ Partial Public Class FlickGrid
                 Return
             ElseIf m_enmSelectedMode = enmSelectedMode.RangeCol Then
                 Return
-            ElseIf m_enmSelectedMode = enmSelectedMode.RangeCol Then
+            ElseIf m_enmSelectedMode = enmSelectedMode.MultiCol Then
+                Return
+            ElseIf m_enmSelectedMode = enmSelectedMode.SingleCell Then
                 Return
             End If
 
         ElseIf intMouseRow <= m_clsRows.HeaderBottomRowIndex OrElse intMouseCol <= m_clsCols.HeaderRightColIndex Then
-            If m_enmSelectedMode = enmSelectedMode.SingleCell Then
+            If m_enmSelectedMode = enmSelectedMode.SingleCell OrElse m_enmSelectedMode = enmSelectedMode.SingleRow OrElse m_enmSelectedMode = enmSelectedMode.SingleCol Then
                 Return
             End If
 
@@ -637,7 +642,8 @@ Partial Public Class FlickGrid
 
         ' Timer ticks arrive on a thread-pool thread. Each tick keeps 90% of the remaining offset.
         ' Example: 50 pixels falls below 1 after 38 ticks, about 760 ms at 20 ms per tick. The
-        ' timer then stops.
+        ' timer then stops. A tick that arrives after the grid is disposed does nothing.
+        If Me.IsDisposed Then Exit Sub
         If Me.InvokeRequired Then
             m_dblOffsetXBk *= 0.9
             m_dblOffsetYBk *= 0.9

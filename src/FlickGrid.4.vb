@@ -494,7 +494,8 @@ Partial Public Class FlickGrid
             For wR = 0 To .m_clsRows.MaxIndex
                 If wR = .m_clsRows.MostIndex2 Then
                     ' The vertical bar's value is the pixel position of the first shown row plus
-                    ' the part of it already scrolled off.
+                    ' the part of it already scrolled off. A top row past MaxIndex is never met,
+                    ' so the value is kept within the bar's range below.
                     iTopAdj = wY + Math.Abs(.m_intAdjustY)
                 End If
                 wRow = .m_clsRows.Rows2(wR)
@@ -569,7 +570,7 @@ Partial Public Class FlickGrid
                     .VScrollBar1.Minimum = hgtTopHead
                     .VScrollBar1.Maximum = wY - 2
                     .VScrollBar1.LargeChange = .VScrollBar1.Height - hgtTopHead
-                    .VScrollBar1.Value = iTopAdj
+                    .VScrollBar1.Value = Math.Min(Math.Max(iTopAdj, .VScrollBar1.Minimum), .VScrollBar1.Maximum)
                 End If
             End If
             If wX > 0 Then
@@ -577,7 +578,7 @@ Partial Public Class FlickGrid
                     .HScrollBar1.Minimum = wdtSb
                     .HScrollBar1.Maximum = wX - 2
                     .HScrollBar1.LargeChange = .HScrollBar1.Width - wdtSb
-                    .HScrollBar1.Value = iLftAdj
+                    .HScrollBar1.Value = Math.Min(Math.Max(iLftAdj, .HScrollBar1.Minimum), .HScrollBar1.Maximum)
                 End If
             End If
             .VScrollBar1.Visible = blnVS
@@ -722,6 +723,8 @@ Partial Public Class FlickGrid
     End Sub
 
     Private Sub MeDispose()
+        ' The flick timer is stopped first, so that no tick runs against the cleared grid.
+        If ThTimer IsNot Nothing Then ThTimer.Dispose()
         ' Clear runs first, while the row, column and cell collections are still assigned.
         Clear(False)
         m_clsDefaultStyle = Nothing

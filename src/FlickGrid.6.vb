@@ -55,24 +55,21 @@ Partial Public Class FlickGrid
         ''' 指定位置に列を挿入します。
         ''' </summary>
         Friend Sub Insert2(ByVal Col As Integer)
-            ' Walk from the highest index down so each entry moves into a key that is already
-            ' free. Going upward, moving 3 to 4 would collide with the entry still stored at
-            ' 4. Index2 is raised with the key so that Index keeps matching the dictionary
-            ' key.
-            For iBef As Integer = m_intMaxIndex To Col Step -1
-                If m_dicCols.ContainsKey(iBef) Then
-                    Dim clsData As ColData = m_dicCols.Item(iBef)
-                    m_dicCols.Remove(iBef)
-                    clsData.Index2 += 1
-                    m_dicCols.Add(clsData.Index2, clsData)
-                End If
-            Next
-
-            ' With Col = -1 the cell table is left as it is, and the selection refresh below
-            ' is given column 1.
-            If Col = -1 Then
-                Col = 1
-            Else
+            ' With Col = -1 (append) nothing shifts: the column settings, the cell table and,
+            ' through the refresh below, the selection stay as they are.
+            If Col <> -1 Then
+                ' Walk from the highest index down so each entry moves into a key that is already
+                ' free. Going upward, moving 3 to 4 would collide with the entry still stored at
+                ' 4. Index2 is raised with the key so that Index keeps matching the dictionary
+                ' key.
+                For iBef As Integer = m_intMaxIndex To Col Step -1
+                    If m_dicCols.ContainsKey(iBef) Then
+                        Dim clsData As ColData = m_dicCols.Item(iBef)
+                        m_dicCols.Remove(iBef)
+                        clsData.Index2 += 1
+                        m_dicCols.Add(clsData.Index2, clsData)
+                    End If
+                Next
                 m_clsOwnerGrid.m_clsCells.Insert(-1, Col)
             End If
 
@@ -1022,7 +1019,7 @@ Partial Public Class FlickGrid
                 m_blnVisible = Value
                 ' -1 means there are no header rows, so there is no header height to refresh.
                 If m_clsOwnerGrid.m_clsRows.HeaderBottomRowIndex <> -1 AndAlso _
-                        m_clsOwnerGrid.m_clsRows.HeaderBottomRowIndex <= m_intIndex Then
+                        m_intIndex <= m_clsOwnerGrid.m_clsRows.HeaderBottomRowIndex Then
                     m_clsOwnerGrid.m_clsRows.RefreshHeaderHeight()
                 End If
                 MeRedraw()
@@ -1061,11 +1058,9 @@ Partial Public Class FlickGrid
                 Return m_intHeight
             End Get
             Set(ByVal Value As Integer)
-                ' Any value is stored as given, and 0 or less is the unset value described
-                ' above.
-                m_intHeight = Value
+                m_intHeight = Math.Max(Value, 0)
                 If m_clsOwnerGrid.m_clsRows.HeaderBottomRowIndex <> -1 AndAlso _
-                        m_clsOwnerGrid.m_clsRows.HeaderBottomRowIndex <= m_intIndex Then
+                        m_intIndex <= m_clsOwnerGrid.m_clsRows.HeaderBottomRowIndex Then
                     m_clsOwnerGrid.m_clsRows.RefreshHeaderHeight()
                 End If
                 MeRedraw()
@@ -1185,7 +1180,7 @@ Partial Public Class FlickGrid
                 ' -1 means there are no header columns, so there is no header width to
                 ' refresh.
                 If m_clsOwnerGrid.m_clsCols.HeaderRightColIndex <> -1 AndAlso _
-                        m_clsOwnerGrid.m_clsCols.HeaderRightColIndex <= m_intIndex Then
+                        m_intIndex <= m_clsOwnerGrid.m_clsCols.HeaderRightColIndex Then
                     m_clsOwnerGrid.m_clsCols.RefreshHeaderWidth()
                 End If
                 MeRedraw()
@@ -1225,11 +1220,9 @@ Partial Public Class FlickGrid
                 Return m_intWidth
             End Get
             Set(ByVal Value As Integer)
-                ' Any value is stored as given. The header width treats only 0 as the default,
-                ' while LeastIndex uses the default for anything below 1.
-                m_intWidth = Value
+                m_intWidth = Math.Max(Value, 0)
                 If m_clsOwnerGrid.m_clsCols.HeaderRightColIndex <> -1 AndAlso _
-                        m_clsOwnerGrid.m_clsCols.HeaderRightColIndex <= m_intIndex Then
+                        m_intIndex <= m_clsOwnerGrid.m_clsCols.HeaderRightColIndex Then
                     m_clsOwnerGrid.m_clsCols.RefreshHeaderWidth()
                 End If
                 MeRedraw()

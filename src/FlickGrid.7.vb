@@ -254,14 +254,14 @@ Partial Public Class FlickGrid
                 End If
 
                 'スタイル取得
-                Dim ClsStyles(2) As FlickGrid.Style
+                Dim ClsStyles(3) As FlickGrid.Style
                 With m_clsOwnerGrid
                     Dim clsRow As FlickGrid.RowData = .m_clsRows.Rows2(Me.m_intRow)
                     Dim clsCol As FlickGrid.ColData = .m_clsCols.Cols2(Me.m_intCol)
                     ' Slot 0 has the highest priority. Each setting below takes the first slot
-                    ' that has a value for it. No other style source is consulted in this
-                    ' property. An order value matching no case leaves all slots Nothing, and the
-                    ' plain value text is returned.
+                    ' that has a value for it. The DefaultStyle is always the last slot, as every
+                    ' order name ends in _Def.
+                    ClsStyles(3) = .m_clsDefaultStyle
                     Select Case .m_enmCellStyleOrder
                         Case enmStyleOrder.Cell_Row_Col_Def
                             If Not m_clsStyle Is Nothing Then ClsStyles(0) = m_clsStyle
@@ -302,6 +302,8 @@ Partial Public Class FlickGrid
                     enmInputControlType = ClsStyles(1).InputControlType
                 ElseIf Not ClsStyles(2) Is Nothing AndAlso ClsStyles(2).InputControlType <> FlickGrid.enmInputControlType.None Then
                     enmInputControlType = ClsStyles(2).InputControlType
+                ElseIf Not ClsStyles(3) Is Nothing Then
+                    enmInputControlType = ClsStyles(3).InputControlType
                 End If
 
                 'チェックボックスタイプはString.Emptyを強制返却
@@ -319,6 +321,8 @@ Partial Public Class FlickGrid
                     clsPullDownList = ClsStyles(1).PullDownList
                 ElseIf Not ClsStyles(2) Is Nothing AndAlso Not ClsStyles(2).PullDownList Is Nothing Then
                     clsPullDownList = ClsStyles(2).PullDownList
+                ElseIf Not ClsStyles(3) Is Nothing Then
+                    clsPullDownList = ClsStyles(3).PullDownList
                 End If
 
                 '表示指定書式取得
@@ -331,6 +335,8 @@ Partial Public Class FlickGrid
                     strFormat = ClsStyles(1).Format
                 ElseIf Not ClsStyles(2) Is Nothing AndAlso ClsStyles(2).Format <> String.Empty Then
                     strFormat = ClsStyles(2).Format
+                ElseIf Not ClsStyles(3) Is Nothing AndAlso ClsStyles(3).Format <> String.Empty Then
+                    strFormat = ClsStyles(3).Format
                 End If
                 If strFormat <> String.Empty Then
                     ' The bare format becomes a composite placeholder. For example, "#,##0" turns
@@ -540,8 +546,7 @@ Partial Public Class FlickGrid
 
         ''' <summary>
         ''' Shallow copy onto Style. The target also takes this style's owner grid and shares the
-        ''' same PullDownList object. GraphDirection, BackImgBorder, BackImgBorderColor and
-        ''' InputControlAllWaysDraw are not copied and keep the target's values. No redraw happens.
+        ''' same PullDownList object. Every setting is copied. No redraw happens.
         ''' </summary>
         Public Sub CopyTo(ByVal Style As Style)
             Style.m_clsOwnerGrid = Me.m_clsOwnerGrid
@@ -551,10 +556,14 @@ Partial Public Class FlickGrid
             Style.m_clrBackColor = Me.m_clrBackColor
             Style.m_clrBackColor2 = Me.m_clrBackColor2
             Style.m_clrGraphColor = Me.m_clrGraphColor
+            Style.m_enmGraphDirection = Me.m_enmGraphDirection
             Style.m_enmBackColorMode = Me.m_enmBackColorMode
             Style.m_enmForeTxtImgWrap = Me.m_enmForeTxtImgWrap
             Style.m_enmBackImgLayout = Me.m_enmBackImgLayout
+            Style.m_blnBackImgBorder = Me.m_blnBackImgBorder
+            Style.m_clrBackImgBorderColor = Me.m_clrBackImgBorderColor
             Style.m_enmInputControlType = Me.m_enmInputControlType
+            Style.m_blnInputControlAllWaysDraw = Me.m_blnInputControlAllWaysDraw
             Style.m_clsPullDownList = Me.m_clsPullDownList
             Style.m_strFormat = Me.m_strFormat
         End Sub

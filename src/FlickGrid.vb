@@ -115,9 +115,10 @@ Partial Public Class FlickGrid
             If disposing AndAlso components IsNot Nothing Then
                 components.Dispose()
             End If
-            ' MeDispose runs whether or not disposing is set, and the Finally makes sure the base
+            ' MeDispose runs only when disposing, as components are disposed; on the finalizer
+            ' thread the grid's graphics are already gone. The Finally makes sure the base
             ' Dispose still runs if it throws.
-            MeDispose()
+            If disposing Then MeDispose()
         Finally
             MyBase.Dispose(disposing)
         End Try
@@ -308,6 +309,8 @@ Partial Public Class FlickGrid
             blnRet = True
         Else
             For intC As Integer = LeftCol To RightCol
+                ' The outer bound is read once, so a RightCol cut by BottomLeft ends the scan here.
+                If intC > RightCol Then Exit For
                 ' The inner bound is read again for each column, so a BottomRow lowered in one
                 ' column already limits the scan of the next.
                 For intR As Integer = TopRow To BottomRow
@@ -326,6 +329,7 @@ Partial Public Class FlickGrid
                 Next
             Next
             For intR As Integer = TopRow To BottomRow
+                If intR > BottomRow Then Exit For
                 For intC As Integer = LeftCol To RightCol
                     Select Case MergePriority
                         Case enmMergePriority.LeftBottom
@@ -345,8 +349,8 @@ Partial Public Class FlickGrid
             DiffRow = BottomRow - TopRow
             DiffCol = RightCol - LeftCol
 
-            ' If trimming leaves only the top-left cell, no merge is made.
-            blnRet = (DiffRow + DiffCol > 0)
+            ' If trimming leaves only the top-left cell, or a negative span, no merge is made.
+            blnRet = (DiffRow >= 0 AndAlso DiffCol >= 0 AndAlso DiffRow + DiffCol > 0)
         End If
 
         If blnRet = False Then Exit Sub

@@ -402,15 +402,15 @@ Partial Public Class FlickGrid
                             Return Nothing
                         End If
 
-                        ' VB evaluates the For bounds once, so Remove2(0) runs exactly MaxIndex -
-                        ' AutoAddMaxIndex times even if MaxIndex changes inside the loop. Example:
-                        ' MaxIndex 120 and AutoAddMaxIndex 100 give 20 removals.
-                        For i As Integer = m_clsRows.AutoAddMaxIndex + 1 To m_clsRows.MaxIndex
-                            m_clsRows.Remove2(0)
+                        ' The first rows after the header are removed, MaxIndex - AutoAddMaxIndex of
+                        ' them. Example: MaxIndex 120 and AutoAddMaxIndex 100 give 20 removals.
+                        Dim intRemoveCount As Integer = m_clsRows.MaxIndex - m_clsRows.AutoAddMaxIndex
+                        For i As Integer = 1 To intRemoveCount
+                            m_clsRows.Remove2(m_clsRows.HeaderBottomRowIndex + 1)
                         Next
-                        ' After rows are removed from the top, MostIndex2 is moved back so the
-                        ' shown rows stay in place.
-                        m_clsRows.MostIndex2 -= m_clsRows.AutoAddCount
+                        ' After rows are removed from the top, MostIndex2 is moved back by as many
+                        ' so the shown rows stay in place.
+                        m_clsRows.MostIndex2 -= intRemoveCount
 
                     End If
 
@@ -505,10 +505,11 @@ Partial Public Class FlickGrid
                             Return Nothing
                         End If
 
-                        For i As Integer = m_clsCols.AutoAddMaxIndex + 1 To m_clsCols.MaxIndex
-                            m_clsCols.Remove2(0)
+                        Dim intRemoveCount As Integer = m_clsCols.MaxIndex - m_clsCols.AutoAddMaxIndex
+                        For i As Integer = 1 To intRemoveCount
+                            m_clsCols.Remove2(m_clsCols.HeaderRightColIndex + 1)
                         Next
-                        m_clsCols.MostIndex2 -= m_clsCols.AutoAddCount
+                        m_clsCols.MostIndex2 -= intRemoveCount
 
                     End If
 

@@ -289,9 +289,7 @@ Partial Public Class FlickGrid
                 Next
             End If
 
-            If Row = -1 Then
-                Row = 1
-            Else
+            If Row <> -1 Then
                 'セル情報イメージの再構成
                 m_clsOwnerGrid.m_clsCells.Insert(Row, -1)
             End If

@@ -163,6 +163,29 @@ Public Class DrawTests
     End Sub
 
     <Fact>
+    Public Sub TopRowPastTheLastRowKeepsTheScrollBarInRangeAndDrawing()
+        g.ScrollBar = True
+        g.Rows.HeaderBottomRowIndex = 0
+        g.Rows.MaxIndex = 50
+        g.Rows.MostIndex = 40
+        g.Rows.MaxIndex = 30
+        g.Rows.MostIndex = 999
+        g.Rows.Rows(21).StyleNew.BackColor = Color.Red
+        g.Rows.MostIndex = 20
+        Assert.Equal(Red, g.Pixel(25, 45))
+    End Sub
+
+    <Fact>
+    Public Sub GridsLeftToTheFinalizerDoNotEndTheProgram()
+        For i As Integer = 1 To 20
+            Dim grdLeft As New FlickGrid.FlickGrid
+            grdLeft.Rows.MaxIndex = 5
+        Next
+        GC.Collect()
+        GC.WaitForPendingFinalizers()
+    End Sub
+
+    <Fact>
     Public Sub VerticalScrollBarAppearsWhenRowsOutgrowTheHeight()
         g.ScrollBar = True
         Dim vsbRows As VScrollBar = g.Controls.OfType(Of VScrollBar)().Single()

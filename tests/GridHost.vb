@@ -25,6 +25,15 @@ Public Class TestGrid
     Public Sub Up(x As Integer, y As Integer)
         OnMouseUp(New MouseEventArgs(MouseButtons.Left, 1, x, y, 0))
     End Sub
+    ''' <summary>(100,150)から上へintUp px、カーソルを動かしてドラッグします（ボタンは離しません）。</summary>
+    Public Sub DragUp(intUp As Integer)
+        Dim ptStart As Point = PointToScreen(New Point(100, 150))
+        Cursor.Position = ptStart
+        Application.DoEvents()
+        Down(100, 150)
+        Cursor.Position = New Point(ptStart.X, ptStart.Y - intUp)
+        MoveTo(100, 150 - intUp)
+    End Sub
     Public Sub Key(k As Keys)
         OnPreviewKeyDown(New PreviewKeyDownEventArgs(k))
     End Sub
@@ -50,6 +59,6 @@ Public MustInherit Class GridTest
     Implements IDisposable
     Protected ReadOnly g As TestGrid = TestGrid.Show()
     Public Sub Dispose() Implements IDisposable.Dispose
-        g.FindForm().Dispose()
+        g.FindForm()?.Dispose()
     End Sub
 End Class

@@ -58,6 +58,22 @@ Public Class InputTests
     End Sub
 
     <Fact>
+    Public Sub HeaderClicksAModeCannotTakeAreIgnored()
+        g.Rows.HeaderBottomRowIndex = 0
+        g.Cols.HeaderRightColIndex = 0
+        For Each objCase In {(enmSelectedMode.SingleCell, 25, 70), (enmSelectedMode.SingleCell, 75, 10),
+                             (enmSelectedMode.SingleRow, 25, 10), (enmSelectedMode.SingleCol, 25, 10),
+                             (enmSelectedMode.MultiRow, 75, 10), (enmSelectedMode.MultiCol, 25, 70)}
+            g.SelectedMode = objCase.Item1
+            g.Down(125, 50)
+            Dim strSelected As String = Selected()
+            g.Down(objCase.Item2, objCase.Item3)
+            Assert.Equal(strSelected, Selected())
+            Assert.Equal({2, 2}, {g.Row, g.Col})
+        Next
+    End Sub
+
+    <Fact>
     Public Sub ArrowHomeAndEndKeysMoveTheActiveCell()
         g.SelectedMode = enmSelectedMode.SingleCell
         g.Rows.Rows(2).Visible = False
@@ -74,6 +90,30 @@ Public Class InputTests
         AddHandler g.CellPreviewKeyDown, Sub(s, e) e.Cancel = True
         g.Key(Keys.Down)
         Assert.Equal({1, 0}, {g.Row, g.Col})
+    End Sub
+
+    <Fact>
+    Public Sub HomeAndEndInNoneModeStayOnDataCells()
+        g.Rows.HeaderBottomRowIndex = 0
+        g.Cols.HeaderRightColIndex = 0
+        g.ActiveCellAddress = New Address(2, 1)
+        g.Key(Keys.End)
+        Assert.Equal({3, 2}, {g.Row, g.Col})
+        g.Key(Keys.Home)
+        Assert.Equal({1, 1}, {g.Row, g.Col})
+    End Sub
+
+    <Fact>
+    Public Sub PageDownFromAPartlyScrolledTopMovesDown()
+        g.Rows.MaxIndex = 50
+        g.Rows.DefaultHeight = 30
+        g.SelectedMode = enmSelectedMode.SingleCell
+        g.Down(25, 10)
+        For i As Integer = 1 To 6
+            g.Key(Keys.Down)
+        Next
+        g.Key(Keys.PageDown)
+        Assert.Equal(7, g.Row)
     End Sub
 
     <Fact>
@@ -100,12 +140,7 @@ Public Class InputTests
     Public Sub FlickDragScrollsAndKeepsGoingAfterRelease()
         g.Rows.MaxIndex = 100
         g.FlickScroll = True
-        Dim ptStart As Point = g.PointToScreen(New Point(100, 150))
-        Cursor.Position = ptStart
-        Application.DoEvents()
-        g.Down(100, 150)
-        Cursor.Position = New Point(ptStart.X, ptStart.Y - 60)
-        g.MoveTo(100, 90)
+        g.DragUp(60)
         Assert.Equal(3, g.Rows.MostIndex)
         g.Up(100, 90)
         '離した後も減速しながらスクロールし、止まる
@@ -116,6 +151,34 @@ Public Class InputTests
             If g.Rows.MostIndex <> intLast Then intLast = g.Rows.MostIndex : dtStill = Now
         End While
         Assert.InRange(g.Rows.MostIndex, 10, 99)
+    End Sub
+
+    <Fact>
+    Public Sub ClosingTheFormDuringAFlickGlideEndsTheGlide()
+        g.Rows.MaxIndex = 100
+        g.FlickScroll = True
+        g.DragUp(60)
+        g.Up(100, 90)
+        g.FindForm().Dispose()
+        Dim dtEnd As Date = Now.AddMilliseconds(300)
+        While Now < dtEnd
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        End While
+        Assert.True(g.IsDisposed)
+    End Sub
+
+    <Fact>
+    Public Sub RowsTrimmedAtTheTopDuringAFlickKeepTheViewInPlace()
+        g.Rows.MaxIndex = 20
+        g.Rows.AutoAddCount = 5
+        g.Rows.AutoAddMaxIndex = 22
+        g.Rows.MostIndex = 11
+        g(11, 0) = "top"
+        g.FlickScroll = True
+        g.DragUp(10)
+        Assert.Equal(22, g.Rows.MaxIndex)
+        Assert.Equal("top", g(g.Rows.MostIndex, 0))
     End Sub
 
     <Fact>
@@ -160,6 +223,20 @@ Public Class InputTests
         g.Down(25, 110)
         g.Key(Keys.Down)
         Assert.Equal(5, g.Rows.MaxIndex)
+    End Sub
+
+    <Fact>
+    Public Sub RowsAddedAtTheEndTrimTheFirstDataRowsNotTheHeader()
+        g.Rows.HeaderBottomRowIndex = 0
+        g.SelectedMode = enmSelectedMode.SingleCell
+        g.Rows.AutoAddCount = 2
+        g.Rows.AutoAddMaxIndex = 4
+        g(0, 0) = "head"
+        g(2, 0) = "two"
+        g.Down(25, 70)
+        g.Key(Keys.Down)
+        Assert.Equal(4, g.Rows.MaxIndex)
+        Assert.Equal({"head", "two"}, {g(0, 0), g(1, 0)})
     End Sub
 
     <Fact>

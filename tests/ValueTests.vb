@@ -48,6 +48,46 @@ Public Class ValueTests
     End Sub
 
     <Fact>
+    Public Sub DefaultStyleIsTheLastSourceOfDataText()
+        g.DefaultStyle.Format = "0.000"
+        g(0, 0) = 1.5
+        Assert.Equal((1.5).ToString("0.000"), g.Cells(0, 0).DataText)
+        g.DefaultStyle.InputControlType = FlickGrid.FlickGrid.enmInputControlType.CheckBox
+        g(0, 0) = True
+        Assert.Equal("", g.Cells(0, 0).DataText)
+    End Sub
+
+    <Fact>
+    Public Sub CopyToCopiesEverySetting()
+        Dim clsStyle As New FlickGrid.FlickGrid.Style(g) With {.GraphDirection = FlickGrid.FlickGrid.enmGraphDirection.RightToLeft,
+            .BackImgBorder = True, .BackImgBorderColor = Color.Red, .InputControlAllWaysDraw = True}
+        clsStyle.CopyTo(g.Cells(0, 0).StyleNew)
+        With g.Cells(0, 0).Style
+            Assert.Equal(FlickGrid.FlickGrid.enmGraphDirection.RightToLeft, .GraphDirection)
+            Assert.Equal({True, True}, {.BackImgBorder, .InputControlAllWaysDraw})
+            Assert.Equal(Color.Red, .BackImgBorderColor)
+        End With
+    End Sub
+
+    <Fact>
+    Public Sub HeaderSizeFollowsItsRowsAndColumnsAndSizesBelowOneAreUnset()
+        g.Rows.MaxIndex = 4
+        g.Cols.MaxIndex = 4
+        g.Rows.HeaderBottomRowIndex = 1
+        g.Cols.HeaderRightColIndex = 2
+        g.Rows.Rows(0).Height = 25
+        g.Cols.Cols(0).Width = 70
+        Assert.Equal({45, 170}, {g.Rows.HeaderHeight, g.Cols.HeaderWidth})
+        g.Rows.Rows(0).Visible = False
+        g.Cols.Cols(0).Visible = False
+        Assert.Equal({20, 100}, {g.Rows.HeaderHeight, g.Cols.HeaderWidth})
+        g.Rows.Rows(1).Height = -5
+        g.Cols.Cols(4).Width = -5
+        Assert.Equal({0, 0}, {g.Rows.Rows(1).Height, g.Cols.Cols(4).Width})
+        Assert.Equal(20, g.Rows.HeaderHeight)
+    End Sub
+
+    <Fact>
     Public Sub MaxIndexSizesGridAndShrinkingClearsCells()
         g.Rows.MaxIndex = 5
         g.Cols.MaxIndex = 3
@@ -90,6 +130,19 @@ Public Class ValueTests
         AddHandler g.RowColMaxIndexChange, Sub(s, e) e.Cancel = True
         g.Rows.Insert(0)
         Assert.Equal(3, g.Rows.MaxIndex)
+    End Sub
+
+    <Fact>
+    Public Sub InsertAtMinusOneAppendsAndShiftsNothing()
+        g.Rows.MaxIndex = 5
+        g.Cols.MaxIndex = 5
+        g.Cols.Cols(2).Width = 70
+        g.ActiveCellAddress = New FlickGrid.FlickGrid.Address(4, 4)
+        g.Rows.Insert(-1)
+        g.Cols.Insert(-1)
+        Assert.Equal({6, 6}, {g.Rows.MaxIndex, g.Cols.MaxIndex})
+        Assert.Equal({4, 4}, {g.Row, g.Col})
+        Assert.Equal({70, 0}, {g.Cols.Cols(2).Width, g.Cols.Cols(3).Width})
     End Sub
 
     <Fact>
@@ -145,6 +198,12 @@ Public Class ValueTests
         Assert.Equal(New Point(2, 1), g.FindRowCol(5))
         Assert.Equal(New Point(3, 2), g.FindRowCol(5, 2, 2))
         Assert.Equal(New Point(2, 1), g.FindColRow(5))
+        '複数条件は全ての条件が揃う行（列）だけを返す
+        g(4, 1) = 4
+        g(4, 2) = 5
+        Assert.Equal(-1, g.FindRow({1, 2}, {5, 5}))
+        Assert.Equal(4, g.FindRow({1, 2}, {4, 5}))
+        Assert.Equal(-1, g.FindCol({2, 4}, {5, 5}))
         Assert.Throws(Of ArgumentOutOfRangeException)(Function() g.FindRow(3, 5))
         Assert.Throws(Of ApplicationException)(Function() g.FindRow({1, 2}, {5}))
     End Sub
@@ -167,6 +226,19 @@ Public Class ValueTests
         g.AddMergeFromTo(3, 3, 4, 4)
         Assert.Null(g.GetMergeInfo(3, 1))
         Assert.Equal({1, 1}, {g.GetMergeInfo(3, 3).Row, g.GetMergeInfo(3, 3).Col})
+    End Sub
+
+    <Fact>
+    Public Sub MergePrioritiesCutTheBlockBeforeAnExistingMerge()
+        g.Rows.MaxIndex = 5
+        g.Cols.MaxIndex = 5
+        g.AddMergeFromTo(1, 3, 2, 3)
+        g.AddMergeFromTo(1, 1, 3, 4, FlickGrid.FlickGrid.enmMergePriority.LeftBottom)
+        Assert.Null(g.GetMergeInfo(1, 1))
+        g.AddMergeFromTo(4, 3, 4, 4)
+        g.AddMergeFromTo(3, 1, 4, 4, FlickGrid.FlickGrid.enmMergePriority.BottomLeft)
+        Assert.Equal({1, 1}, {g.GetMergeInfo(3, 1).Row, g.GetMergeInfo(3, 1).Col})
+        Assert.Equal({0, 1}, {g.GetMergeInfo(4, 3).Row, g.GetMergeInfo(4, 3).Col})
     End Sub
 
     <Fact>
