@@ -53,6 +53,15 @@ Public Class DrawTests
     End Sub
 
     <Fact>
+    Public Sub SuspendLayoutHoldsBackTheDrawUntilResumeLayout()
+        g.SuspendLayout()
+        g.Cells(1, 1).StyleNew.BackColor = Color.Red
+        Assert.Equal(White, g.Pixel(75, 30))
+        g.ResumeLayout()
+        Assert.Equal(Red, g.Pixel(75, 30))
+    End Sub
+
+    <Fact>
     Public Sub HiddenRowTakesNoSpace()
         g.Rows.Rows(2).StyleNew.BackColor = Color.Red
         g.Rows.Rows(1).Visible = False

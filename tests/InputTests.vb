@@ -31,6 +31,34 @@ Public Class InputTests
     End Sub
 
     <Fact>
+    Public Sub PressRaisesCellMouceClickFirstAndCancelSkipsTheSelection()
+        g.Rows.MaxIndex = 5
+        g.Cols.MaxIndex = 5
+        g.Rows.HeaderBottomRowIndex = 0
+        g.Cols.HeaderRightColIndex = 0
+        g.SelectedMode = enmSelectedMode.RangeCell
+        g(2, 3) = "abc"
+        Dim lstArgs As New List(Of FlickGridEventArgs)
+        AddHandler g.CellMouceClick, Sub(s, e) lstArgs.Add(e)
+        g.Down(175, 50)
+        g.Up(175, 50)
+        With lstArgs.Single()
+            Assert.Equal({2, 3}, {.Row, .Col})
+            Assert.Equal("abc", .OldValue)
+            Assert.Equal(FlickGridEventArgs.enmEventType.MouceLeftButtonSingleClick, .EventType)
+        End With
+        Assert.Equal({2, 3}, {g.Row, g.Col})
+        Dim intSelectChanges As Integer = 0
+        AddHandler g.SelectCellChange, Sub(s, e) intSelectChanges += 1
+        AddHandler g.CellMouceClick, Sub(s, e) e.Cancel = True
+        g.Down(225, 90)
+        g.Up(225, 90)
+        Assert.Equal(2, lstArgs.Count)
+        Assert.Equal({2, 3}, {g.Row, g.Col})
+        Assert.Equal(0, intSelectChanges)
+    End Sub
+
+    <Fact>
     Public Sub DragSelectsARangeFromTheActiveCell()
         g.SelectedMode = enmSelectedMode.RangeCell
         g.Down(75, 30)

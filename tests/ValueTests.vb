@@ -104,6 +104,38 @@ Public Class ValueTests
     End Sub
 
     <Fact>
+    Public Sub CleanEmptiesTheBodyAndClearShrinksToTheHeader()
+        g.Rows.MaxIndex = 5
+        g.Cols.MaxIndex = 4
+        g.Rows.HeaderBottomRowIndex = 0
+        g.Cols.HeaderRightColIndex = 0
+        Dim subFill = Sub()
+                       For intRow As Integer = 0 To g.Rows.MaxIndex
+                           For intCol As Integer = 0 To g.Cols.MaxIndex
+                               g(intRow, intCol) = intRow & "," & intCol
+                           Next
+                       Next
+                   End Sub
+        subFill()
+        g.Rows.Rows(2).Height = 30
+        g.Clean(True)
+        Assert.Equal({Nothing, Nothing, Nothing}, {g(1, 1), g(2, 3), g(5, 4)})
+        Assert.Equal(0, g.Rows.Rows(2).Height)
+        Assert.Equal({"0,0", "0,3", "2,0"}, {g(0, 0), g(0, 3), g(2, 0)})
+        Assert.Equal({5, 4}, {g.Rows.MaxIndex, g.Cols.MaxIndex})
+        subFill()
+        g.Clear(True)
+        Assert.Equal({0, 0}, {g.Rows.MaxIndex, g.Cols.MaxIndex})
+        Assert.Equal("0,0", g(0, 0))
+        g.Rows.MaxIndex = 5
+        g.Cols.MaxIndex = 4
+        Assert.Null(g(2, 3))
+        g.Clear(False)
+        Assert.Equal({0, 0}, {g.Rows.MaxIndex, g.Cols.MaxIndex})
+        Assert.Null(g(0, 0))
+    End Sub
+
+    <Fact>
     Public Sub InsertAndRemoveShiftValuesSettingsAndActiveCell()
         g.Rows.MaxIndex = 3
         g.Cols.MaxIndex = 2
