@@ -7,7 +7,8 @@ Partial Public Class FlickGrid
 
     Private Sub Grd_MouseSelectRowCol(ByVal intMouseRow As Integer, ByVal intMouseCol As Integer, ByVal blnMouseDown As Boolean)
 
-        If m_enmSelectedMode = enmSelectedMode.None Then
+        ' -1 is a press past the last row or column, which is no cell and no header.
+        If m_enmSelectedMode = enmSelectedMode.None OrElse intMouseRow = -1 OrElse intMouseCol = -1 Then
             Return
         End If
 
@@ -741,11 +742,11 @@ Partial Public Class FlickGrid
         Dim intRowCount As Integer = CInt(Math.Ceiling(CDbl(Abs(e.Delta) / m_clsRows.DefaultHeight)) * Sign(e.Delta) * -1)
 
         ' The first scrolled row is clamped so that it never moves into the header rows or past
-        ' MaxIndex.
+        ' MaxIndex. With no rows below the header it stays on the first row after the header.
         If m_clsRows.MostIndex2 + intRowCount <= m_clsRows.HeaderBottomRowIndex Then
             m_clsRows.MostIndex2 = m_clsRows.HeaderBottomRowIndex + 1
         ElseIf m_clsRows.MostIndex2 + intRowCount >= m_clsRows.MaxIndex Then
-            m_clsRows.MostIndex2 = m_clsRows.MaxIndex
+            m_clsRows.MostIndex2 = Max(m_clsRows.MaxIndex, m_clsRows.HeaderBottomRowIndex + 1)
         Else
             m_clsRows.MostIndex2 += intRowCount
         End If

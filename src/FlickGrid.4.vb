@@ -759,15 +759,18 @@ Partial Public Class FlickGrid
         For i As Integer = m_clsSelectedCells.Cells.Count - 1 To 0 Step -1
             adr = m_clsSelectedCells.Cells(i)
             ' A -1 row or column in an address is never shifted or removed.
+            ' An entry the row pass removed is not looked at again by the column pass.
             If adr.Row <> -1 AndAlso Row >= 0 Then
                 Select Case addCnt
                     Case 0
                         If adr.Row > m_clsRows.MaxIndex Then
                             m_clsSelectedCells.Cells.RemoveAt(i)
+                            Continue For
                         End If
                     Case -1
                         If adr.Row = Row Then
                             m_clsSelectedCells.Cells.RemoveAt(i)
+                            Continue For
                         ElseIf adr.Row > Row Then
                             adr.Row -= 1
                         End If
@@ -776,6 +779,7 @@ Partial Public Class FlickGrid
                             adr.Row += 1
                             If adr.Row > m_clsRows.MaxIndex Then
                                 m_clsSelectedCells.Cells.RemoveAt(i)
+                                Continue For
                             End If
                         End If
                 End Select

@@ -134,12 +134,15 @@ Partial Public Class FlickGrid
                     clsArray = Nothing
                 Else
                     ' Elements are read through a property named Item called with an Integer
-                    ' index, as List(Of T) exposes it.
-                    If clsType.GetProperty("Item") IsNot Nothing Then
-                        Dim clsPropertyInfo As PropertyInfo = clsType.GetProperty("Item")
+                    ' index, as List(Of T) exposes it. A collection without one, such as a
+                    ' Queue, is copied out in its own order.
+                    If clsType.GetProperty("Item", {GetType(Integer)}) IsNot Nothing Then
+                        Dim clsPropertyInfo As PropertyInfo = clsType.GetProperty("Item", {GetType(Integer)})
                         For i = 0 To intCount - 1
                             objDataSource(i) = clsPropertyInfo.GetValue(CObj(m_objDataSource), New Object() {i})
                         Next
+                    Else
+                        CType(m_objDataSource, Collections.ICollection).CopyTo(objDataSource, 0)
                     End If
                 End If
 

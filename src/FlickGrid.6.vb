@@ -525,14 +525,12 @@ Partial Public Class FlickGrid
                     If clsCell IsNot Nothing Then
 
                         If DataValue Then clsCell.DataValue = Nothing
-                        ' The cell owns its images, so they are disposed here and not just
-                        ' released.
+                        ' The images are released; the ForeImage setter disposes a copy the
+                        ' cell made itself, and the caller's images stay usable.
                         If ForeImage AndAlso clsCell.ForeImage IsNot Nothing Then
-                            clsCell.ForeImage.Dispose()
                             clsCell.ForeImage = Nothing
                         End If
                         If BackImage AndAlso clsCell.BackImage IsNot Nothing Then
-                            clsCell.BackImage.Dispose()
                             clsCell.BackImage = Nothing
                         End If
                         If Tag Then clsCell.Tag = Nothing
@@ -1260,6 +1258,7 @@ Partial Public Class FlickGrid
         Private m_objDataItem As Object           ''' データベース読込アイテム
 
         Private m_imgForeImage As Image           '' 描画前景イメージ
+        Private m_blnForeImageCopy As Boolean     '' 前景イメージが透過色用にセルが作った複製か
         Private m_imgBackImage As Image           '' 描画背景イメージ
         ''' <summary>
         ''' A cell whose MergeSize is set is kept by Clean3 even if it has no other content.
@@ -1281,14 +1280,13 @@ Partial Public Class FlickGrid
             m_objTag = Nothing
             m_objDataValue = Nothing
             m_objDataItem = Nothing
-            ' The cell owns its images, so they are disposed together with it.
-            If m_imgForeImage IsNot Nothing Then
+            ' Only a fore image copy the cell made itself is its own and is disposed with it.
+            ' Images the caller gave stay usable to the caller and to other cells.
+            If m_blnForeImageCopy Then
                 m_imgForeImage.Dispose()
             End If
+            m_blnForeImageCopy = False
             m_imgForeImage = Nothing
-            If m_imgBackImage IsNot Nothing Then
-                m_imgBackImage.Dispose()
-            End If
             m_imgBackImage = Nothing
             m_clsOwnerGrid = Nothing
             m_intRow = Nothing

@@ -159,11 +159,11 @@ Partial Public Class FlickGrid
             m_objTag = Nothing
             m_objDataValue = Nothing
             m_objDataItem = Nothing
-            ' The stored images are disposed here. When ForeImage or BackImage holds the caller's
-            ' own object, that object becomes unusable to the caller.
-            If Not m_imgForeImage Is Nothing Then m_imgForeImage.Dispose()
+            ' Only a fore image copy the cell made itself is disposed here. Images the caller
+            ' gave are released and stay usable to the caller and to other cells.
+            If m_blnForeImageCopy Then m_imgForeImage.Dispose()
+            m_blnForeImageCopy = False
             m_imgForeImage = Nothing
-            If Not m_imgBackImage Is Nothing Then m_imgBackImage.Dispose()
             m_imgBackImage = Nothing
             MeRedraw()
         End Sub
@@ -389,8 +389,8 @@ Partial Public Class FlickGrid
                             '指定書式のある場合
                             Return String.Format(strFormat, prpPropertyInfo.GetValue(m_objDataItem, Nothing))
                         Else
-                            '指定書式のない場合
-                            Return prpPropertyInfo.GetValue(m_objDataItem, Nothing).ToString
+                            '指定書式のない場合（Nothingは空文字列）
+                            Return Convert.ToString(prpPropertyInfo.GetValue(m_objDataItem, Nothing))
                         End If
                     End If
                 End If
@@ -439,6 +439,9 @@ Partial Public Class FlickGrid
                 Return m_imgForeImage
             End Get
             Set(ByVal Value As System.Drawing.Image)
+                ' A copy the cell made for the image it replaces is its own and is disposed.
+                If m_blnForeImageCopy AndAlso Value IsNot m_imgForeImage Then m_imgForeImage.Dispose()
+                m_blnForeImageCopy = False
                 If Not Value Is Nothing Then
                     ' When a transparent colour is set, a Bitmap copy is stored with that colour
                     ' made transparent, and the caller's image is left unchanged. Otherwise the
@@ -447,6 +450,7 @@ Partial Public Class FlickGrid
                         Dim bmpBitmap As Bitmap = New Bitmap(Value)
                         bmpBitmap.MakeTransparent(m_clsOwnerGrid.Cells.ForeImageTranceparentColor)
                         Value = bmpBitmap
+                        m_blnForeImageCopy = True
                     End If
                 End If
                 m_imgForeImage = Value

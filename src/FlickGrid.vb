@@ -190,16 +190,16 @@ Partial Public Class FlickGrid
     ''' resumes base layout while the other still holds it.
     ''' </summary>
     Public Sub SuspendLayout()
+        If Not m_blnSuspendLayouted AndAlso Not m_blnSuspendLayouted2 Then MyBase.SuspendLayout()
         m_blnSuspendLayouted = True
-        MyBase.SuspendLayout()
     End Sub
     ''' <summary>
     ''' Both flags are Booleans, not counters: one resume clears any number of suspends of the same
-    ''' kind.
+    ''' kind. So base layout is suspended once, by whichever flag is set first.
     ''' </summary>
     Private Sub suspendLayout2()
+        If Not m_blnSuspendLayouted AndAlso Not m_blnSuspendLayouted2 Then MyBase.SuspendLayout()
         m_blnSuspendLayouted2 = True
-        MyBase.SuspendLayout()
     End Sub
     ''' <summary>
     ''' Base layout resumes and the grid redraws only when no internal suspension is open. Otherwise

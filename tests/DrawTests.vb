@@ -59,6 +59,14 @@ Public Class DrawTests
         Assert.Equal(White, g.Pixel(75, 30))
         g.ResumeLayout()
         Assert.Equal(Red, g.Pixel(75, 30))
+        '内部の中断（Clean、Clear）の後もレイアウトは再開している
+        g.SuspendLayout()
+        g.Clean(True)
+        g.ResumeLayout()
+        g.Clear(True)
+        Dim pnlFill As New Panel With {.Dock = DockStyle.Fill}
+        g.Controls.Add(pnlFill)
+        Assert.Equal(g.ClientSize, pnlFill.Size)
     End Sub
 
     <Fact>
@@ -138,6 +146,15 @@ Public Class DrawTests
         g.Cells(1, 1).Style.ForeTxtImgWrap = FlickGrid.FlickGrid.enmTextImageWrap.MostText
         Assert.Equal(0, fncLime())
         Assert.Contains(Enumerable.Range(62, 36), Function(x) g.Pixel(x, 30) = Color.Lime.ToArgb())
+        '同じ画像を持つ他のセルと呼び出し側は、Clean後もその画像を使える
+        g.Cells(2, 1).ForeImage = bmpFore
+        g.Cells(1, 1).Clean()
+        g.Clean(True)
+        g.Cells(2, 1).ForeImage = bmpFore
+        g.Cells(3, 1).ForeImage = bmpFore
+        g.Rows.Remove(2)
+        Assert.Equal(Color.Lime.ToArgb(), bmpFore.GetPixel(0, 0).ToArgb())
+        Assert.Contains(Enumerable.Range(50, 50), Function(x) g.Pixel(x, 50) = Color.Lime.ToArgb())
     End Sub
 
     <Fact>

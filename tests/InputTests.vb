@@ -67,6 +67,9 @@ Public Class InputTests
         g.Up(125, 50)
         g.MoveTo(25, 70)
         Assert.Equal("1,1 1,2 2,1 2,2", Selected())
+        '最終行より下の空き領域の押下は何も選択しない
+        g.Down(75, 150)
+        Assert.Equal("1,1 1,2 2,1 2,2", Selected())
     End Sub
 
     <Fact>
@@ -146,6 +149,9 @@ Public Class InputTests
 
     <Fact>
     Public Sub WheelScrollbarAndPageDownScrollTheRows()
+        g.Rows.MaxIndex = -1
+        g.Wheel(-120)
+        Assert.Equal(0, g.Rows.MostIndex)
         g.Rows.MaxIndex = 50
         g.Wheel(-120)
         Assert.Equal(6, g.Rows.MostIndex)

@@ -43,6 +43,9 @@ Public Class ValueTests
         Assert.Equal("", g.Cells(1, 2).DataText)
         g.Cells(1, 2).DataItem = tblKind.Rows(0)
         Assert.Equal("seven", g.Cells(1, 2).DataText)
+        g.Cols.Cols(2).Style.PullDownList = New FlickGrid.FlickGrid.PullDownList({New Fruit With {.Qty = 1}}, "Name", "Qty")
+        g.Cells(1, 2).DataItem = New Fruit With {.Qty = 1}
+        Assert.Equal("", g.Cells(1, 2).DataText)
         g.Cols.Cols(2).StyleNew.InputControlType = FlickGrid.FlickGrid.enmInputControlType.CheckBox
         Assert.Equal("", g.Cells(1, 2).DataText)
     End Sub
@@ -196,6 +199,8 @@ Public Class ValueTests
         g.DataSource = New List(Of Integer) From {10, 20, 30}
         Assert.Equal({3, 1, 0, 0}, {g.Rows.MaxIndex, g.Cols.MaxIndex, g.Rows.HeaderBottomRowIndex, g.Cols.HeaderRightColIndex})
         Assert.Equal({"Int32", 10, 30}, {g(0, 1), g(1, 1), g(3, 1)})
+        g.DataSource = New Queue(Of String)({"a", "b"})
+        Assert.Equal({"String", "a", "b"}, {g(0, 1), g(1, 1), g(2, 1)})
     End Sub
 
     Public Class Fruit
