@@ -1185,7 +1185,7 @@ Partial Public Class FlickGrid
 
             Dim DispRows As Integer
             Dim RowHeight As Integer
-            Dim RowCount As Integer
+            Dim nRWork As Integer
             Dim RowData As RowData
 
             nC = m_adrActiveCell.Col
@@ -1209,7 +1209,7 @@ Partial Public Class FlickGrid
 
             nR = m_clsRows.MostIndex2
             RowHeight = 0
-            RowCount = -1
+            nRWork = -1
 
             For nR = nR To m_clsRows.MaxIndex
 
@@ -1237,7 +1237,7 @@ Partial Public Class FlickGrid
                         Exit For
                     End If
                     '表示行インデックスの記録
-                    RowCount = nR
+                    nRWork = nR
 
                     ' Only the current top row is shown short by the sub-row offset.
                     If nR = m_clsRows.MostIndex2 Then
@@ -1250,9 +1250,9 @@ Partial Public Class FlickGrid
 
             ' If the rows down to MaxIndex never filled a page, the target is the last visible
             ' row.
-            If Not EndLFlg AndAlso RowCount <> -1 Then
+            If Not EndLFlg AndAlso nRWork <> -1 Then
                 '1ページ分の行高さに満たなかった場合
-                nR = RowCount
+                nR = nRWork
             End If
 
             '   列方向は、"END"と同様

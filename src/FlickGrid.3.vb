@@ -325,13 +325,13 @@ Partial Public Class FlickGrid
             Exit Sub
         End If
 
-        Dim intMouceRow As Integer = Grd_CnvYToRow(e.Y)
+        Dim intMouseRow As Integer = Grd_CnvYToRow(e.Y)
         Dim intMouseCol As Integer = Grd_CnvXToCol(e.X)
 
         ' A MaxIndex of -1 means no upper limit. Otherwise a hit past the last row or column
         ' becomes -1.
-        If m_clsRows.MaxIndex <> -1 AndAlso intMouceRow > m_clsRows.MaxIndex Then
-            intMouceRow = -1
+        If m_clsRows.MaxIndex <> -1 AndAlso intMouseRow > m_clsRows.MaxIndex Then
+            intMouseRow = -1
         End If
         If m_clsCols.MaxIndex <> -1 AndAlso intMouseCol > m_clsCols.MaxIndex Then
             intMouseCol = -1
@@ -347,18 +347,18 @@ Partial Public Class FlickGrid
         'Size change?
         Dim blnHnd As Boolean = True
 
-        cellData = m_clsCells.Cells2(intMouceRow, intMouseCol)
+        cellData = m_clsCells.Cells2(intMouseRow, intMouseCol)
         objValue = Nothing
         If Not cellData Is Nothing Then objValue = cellData.DataValue
         cellData = Nothing
 
         Dim MouseClickEv As FlickGridEventArgs = Nothing
         If e.Clicks > 1 Then
-            MouseClickEv = New FlickGridEventArgs(intMouceRow, intMouseCol, objValue _
+            MouseClickEv = New FlickGridEventArgs(intMouseRow, intMouseCol, objValue _
                                                                         , Nothing _
                                                                         , FlickGridEventArgs.enmEventType.MouceLeftButtonDoubleClick)
         Else
-            MouseClickEv = New FlickGridEventArgs(intMouceRow, intMouseCol, objValue _
+            MouseClickEv = New FlickGridEventArgs(intMouseRow, intMouseCol, objValue _
                                                                         , Nothing _
                                                                         , FlickGridEventArgs.enmEventType.MouceLeftButtonSingleClick)
         End If
@@ -372,16 +372,16 @@ Partial Public Class FlickGrid
         ' scrolled data column, or at that column when there is no header column.
         If m_clsCols.MaxIndex <> -1 AndAlso intMouseCol < m_clsCols.MostIndex2 + CInt(IIf(m_clsCols.HeaderRightColIndex = -1, 1, 0)) AndAlso wY >= e.Y AndAlso wY - 2 <= e.Y Then
             'Row Size Change?
-            m_objResizeRowCol = m_clsRows.Rows(intMouceRow)
-            wRowColSizeChangeEventArgs = New FlickGridEventArgs(intMouceRow, -1, 0, Nothing, FlickGridEventArgs.enmEventType.Change_Row_Height)
-            wRow = m_clsRows.Rows2(intMouceRow)
+            m_objResizeRowCol = m_clsRows.Rows(intMouseRow)
+            wRowColSizeChangeEventArgs = New FlickGridEventArgs(intMouseRow, -1, 0, Nothing, FlickGridEventArgs.enmEventType.Change_Row_Height)
+            wRow = m_clsRows.Rows2(intMouseRow)
             If wRow Is Nothing OrElse wRow.Height = 0 Then
                 wRowColSizeChangeEventArgs.OldValue = m_clsRows.DefaultHeight
             Else
                 wRowColSizeChangeEventArgs.OldValue = wRow.Height
             End If
 
-        ElseIf m_clsRows.MaxIndex <> -1 AndAlso intMouceRow < m_clsRows.MostIndex2 + CInt(IIf(m_clsRows.HeaderBottomRowIndex = -1, 1, 0)) AndAlso wX >= e.X AndAlso wX - 2 <= e.X Then
+        ElseIf m_clsRows.MaxIndex <> -1 AndAlso intMouseRow < m_clsRows.MostIndex2 + CInt(IIf(m_clsRows.HeaderBottomRowIndex = -1, 1, 0)) AndAlso wX >= e.X AndAlso wX - 2 <= e.X Then
             'Col Size Change?
             m_objResizeRowCol = m_clsCols.Cols(intMouseCol)
             wRowColSizeChangeEventArgs = New FlickGridEventArgs(-1, intMouseCol, 0, Nothing, FlickGridEventArgs.enmEventType.Change_Col_Width)
@@ -416,7 +416,7 @@ Partial Public Class FlickGrid
             Dim adsOld As List(Of Address) = GetSelectedCellsClone(m_clsSelectedCells.Cells)
             Dim adrOld As Address = New Address(m_adrActiveCell.Row, m_adrActiveCell.Col)
 
-            Call Grd_MouseSelectRowCol(intMouceRow, intMouseCol, True)
+            Call Grd_MouseSelectRowCol(intMouseRow, intMouseCol, True)
 
             Dim blnActiveCellChanged As Boolean = Not (m_adrActiveCell.Row = adrOld.Row AndAlso m_adrActiveCell.Col = adrOld.Col)
             Dim blnSelectCellChanged As Boolean = Not GetSelectedCellsEquals(m_clsSelectedCells.Cells, adsOld)
@@ -450,7 +450,7 @@ Partial Public Class FlickGrid
 
             Call suspendLayout2()
 
-            Call SelectShowCell(intMouceRow, intMouseCol)
+            Call SelectShowCell(intMouseRow, intMouseCol)
 
             Call ResumeLayout2(False)
 
@@ -461,7 +461,7 @@ Partial Public Class FlickGrid
             If m_blnStartedTextEditorWithSingleClick _
                 OrElse (m_blnStartedTextEditorWithSingleClick = False AndAlso e.Clicks > 1) Then
                 m_enmEditorStatus = enmEditorStatus.BeginEdit
-                BeginEditor(intMouceRow, intMouseCol)
+                BeginEditor(intMouseRow, intMouseCol)
             End If
         End If
 

@@ -70,7 +70,7 @@ Partial Public Class FlickGrid
                 End If
             End If
         End If
-        Dim heighlightWidth As Integer = CInt(barMargin(2) / 2)
+        Dim highlightWidth As Integer = CInt(barMargin(2) / 2)
 
         If barMargin(2) < 1 Then barMargin(2) = 1
         If barMargin(3) < 1 Then barMargin(3) = 1
@@ -108,14 +108,14 @@ Partial Public Class FlickGrid
 
         grad(4, 0) = gcr
         grad(4, 1) = Color.White
-        grad(4, 2) = New Rectangle(m_clsCells.GraphPadding.Left + 1, m_clsCells.GraphPadding.Top + 1, heighlightWidth, 1)
-        grad(4, 3) = New Rectangle(m_clsCells.GraphPadding.Left + 2, m_clsCells.GraphPadding.Top + 1, heighlightWidth, 1)
+        grad(4, 2) = New Rectangle(m_clsCells.GraphPadding.Left + 1, m_clsCells.GraphPadding.Top + 1, highlightWidth, 1)
+        grad(4, 3) = New Rectangle(m_clsCells.GraphPadding.Left + 2, m_clsCells.GraphPadding.Top + 1, highlightWidth, 1)
         grad(4, 4) = LinearGradientMode.Horizontal
 
         grad(5, 0) = Color.White
         grad(5, 1) = gcr
-        grad(5, 2) = New Rectangle(m_clsCells.GraphPadding.Left + barMargin(2) - heighlightWidth - 1, m_clsCells.GraphPadding.Top + 1, heighlightWidth, 1)
-        grad(5, 3) = New Rectangle(m_clsCells.GraphPadding.Left + barMargin(2) - heighlightWidth + 0, m_clsCells.GraphPadding.Top + 1, heighlightWidth, 1)
+        grad(5, 2) = New Rectangle(m_clsCells.GraphPadding.Left + barMargin(2) - highlightWidth - 1, m_clsCells.GraphPadding.Top + 1, highlightWidth, 1)
+        grad(5, 3) = New Rectangle(m_clsCells.GraphPadding.Left + barMargin(2) - highlightWidth + 0, m_clsCells.GraphPadding.Top + 1, highlightWidth, 1)
         grad(5, 4) = LinearGradientMode.Horizontal
 
         grad(6, 0) = ConvertToColor(hsv(0), hsv(1), hsv(2) * 0.3, hsv(3))
@@ -219,7 +219,7 @@ Partial Public Class FlickGrid
         Dim lstMerge As New List(Of Address)
         Dim intR0, intC0 As Integer
 
-        m_g.FillRectangle(m_GridBackColor, intLeft, intTop, Me.Width - intLeft, Me.Height - intTop)
+        m_g.FillRectangle(m_blsGridBackColor, intLeft, intTop, Me.Width - intLeft, Me.Height - intTop)
         '見出しの境界線色は、無指定（Color.Empty。PenによってはARGB値0で返る）時はセルの境界線色
         Using penRight As New Pen(If(blnHead AndAlso m_clsCells.HeadBorderRightColor.ToArgb() <> 0, m_clsCells.HeadBorderRightColor, m_clsCells.BorderRightColor)), _
               penUnder As New Pen(If(blnHead AndAlso m_clsCells.HeadBorderUnderColor.ToArgb() <> 0, m_clsCells.HeadBorderUnderColor, m_clsCells.BorderUnderColor))
@@ -483,7 +483,7 @@ Partial Public Class FlickGrid
         With Me
             Dim hgtC As Integer = Me.ClientRectangle.Height
             Dim wdtC As Integer = Me.ClientRectangle.Width
-            Dim hgtSb, wdtSb As Integer
+            Dim hgtSb, wdtLeftHead As Integer
             Dim iTopAdj, iLftAdj As Integer
             Dim hgtAll, wdtAll As Integer
             Dim hgtTopHead As Integer
@@ -521,7 +521,7 @@ Partial Public Class FlickGrid
             Next
             wX = 0
             iLftAdj = 0
-            wdtSb = 0
+            wdtLeftHead = 0
             For wC = 0 To .m_clsCols.MaxIndex
                 If wC = .m_clsCols.MostIndex2 Then
                     iLftAdj = wX + Math.Abs(.m_intAdjustX)
@@ -539,7 +539,7 @@ Partial Public Class FlickGrid
                     End If
                 End If
                 If wC = .m_clsCols.HeaderRightColIndex Then
-                    wdtSb = wX
+                    wdtLeftHead = wX
                 End If
             Next
             ' Showing one bar shrinks the client area for the other, so the test runs twice.
@@ -575,9 +575,9 @@ Partial Public Class FlickGrid
             End If
             If wX > 0 Then
                 If blnHS = True Then
-                    .HScrollBar1.Minimum = wdtSb
+                    .HScrollBar1.Minimum = wdtLeftHead
                     .HScrollBar1.Maximum = wX - 2
-                    .HScrollBar1.LargeChange = .HScrollBar1.Width - wdtSb
+                    .HScrollBar1.LargeChange = .HScrollBar1.Width - wdtLeftHead
                     .HScrollBar1.Value = Math.Min(Math.Max(iLftAdj, .HScrollBar1.Minimum), .HScrollBar1.Maximum)
                 End If
             End If
@@ -728,10 +728,10 @@ Partial Public Class FlickGrid
         ' Clear runs first, while the row, column and cell collections are still assigned.
         Clear(False)
         m_clsDefaultStyle = Nothing
-        If Not m_GridBackColor Is Nothing Then
-            m_GridBackColor.Dispose()
+        If Not m_blsGridBackColor Is Nothing Then
+            m_blsGridBackColor.Dispose()
         End If
-        m_GridBackColor = Nothing
+        m_blsGridBackColor = Nothing
         m_clsSelectedCells.Cells.Clear()
         m_clsSelectedCells.Cells = Nothing
         ' These brushes are disposed without a Nothing check, so they must exist before this runs.

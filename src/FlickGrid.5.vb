@@ -177,13 +177,13 @@ Partial Public Class FlickGrid
                         If objDataSource(0).GetType().GetProperties().Length > 0 Then
                             'プロパティがある場合
 
-                            Dim clsBasePropertyInfarr() As PropertyInfo = _
+                            Dim clsBasePropertyInfoarr() As PropertyInfo = _
                                     objDataSource(0).GetType().GetProperties()
                             Dim clsBasePropertyInfo As PropertyInfo = Nothing
                             Dim lstUsePropertyInfo As List(Of PropertyInfo) = New List(Of PropertyInfo)
-                            For i = 0 To clsBasePropertyInfarr.Length - 1
+                            For i = 0 To clsBasePropertyInfoarr.Length - 1
                                 'インデックス付きプロパティ以外
-                                clsBasePropertyInfo = clsBasePropertyInfarr(i)
+                                clsBasePropertyInfo = clsBasePropertyInfoarr(i)
                                 ' Indexed properties take parameters and cannot be read
                                 ' without an index, so only parameterless properties become
                                 ' columns.
@@ -229,7 +229,7 @@ Partial Public Class FlickGrid
                             Else
                             End If
                             clsBasePropertyInfo = Nothing
-                            clsBasePropertyInfarr = Nothing
+                            clsBasePropertyInfoarr = Nothing
                             lstUsePropertyInfo.Clear()
                             lstUsePropertyInfo = Nothing
 

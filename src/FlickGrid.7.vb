@@ -982,7 +982,7 @@ Partial Public Class FlickGrid
         ''' Kept in the order given; this class neither sorts nor removes duplicates, and both
         ''' corner properties scan every entry.
         ''' </summary>
-        Private m_dicSelectedCells As New List(Of Address)
+        Private m_lstSelectedCells As New List(Of Address)
 
         Public Sub New(ByVal OwnerGrid As FlickGrid)
             'オーナーグリッドオブジェクト連結
@@ -994,24 +994,24 @@ Partial Public Class FlickGrid
         ''' </summary>
         Default Public ReadOnly Property Item(ByVal Index As Integer) As Address
             Get
-                Return m_dicSelectedCells.Item(Index)
+                Return m_lstSelectedCells.Item(Index)
             End Get
         End Property
 
         Public Property Cells() As List(Of Address)
             Get
-                Return m_dicSelectedCells
+                Return m_lstSelectedCells
             End Get
             Set(ByVal value As List(Of Address))
                 ' Replaces the list object itself. Nothing is accepted and makes both corner
                 ' properties return Nothing.
-                m_dicSelectedCells = value
+                m_lstSelectedCells = value
             End Set
         End Property
 
         Public ReadOnly Property LeftTopAddress() As Address
             Get
-                If m_dicSelectedCells Is Nothing OrElse m_dicSelectedCells.Count = 0 Then
+                If m_lstSelectedCells Is Nothing OrElse m_lstSelectedCells.Count = 0 Then
                     'セル選択が無い場合Nothingを返す
                     Return Nothing
                 End If
@@ -1020,7 +1020,7 @@ Partial Public Class FlickGrid
                 'まず初期値に最大位置を設定する
                 Dim adrLeftTop As New Address(m_clsOwnerGrid.m_clsRows.MaxIndex, m_clsOwnerGrid.m_clsCols.MaxIndex)
 
-                For Each adr As Address In m_dicSelectedCells
+                For Each adr As Address In m_lstSelectedCells
                     If adrLeftTop.Row > adr.Row Then adrLeftTop.Row = adr.Row
                     If adrLeftTop.Col > adr.Col Then adrLeftTop.Col = adr.Col
                 Next
@@ -1067,7 +1067,7 @@ Partial Public Class FlickGrid
 
         Public ReadOnly Property RightBottomAddress() As Address
             Get
-                If m_dicSelectedCells Is Nothing OrElse m_dicSelectedCells.Count = 0 Then
+                If m_lstSelectedCells Is Nothing OrElse m_lstSelectedCells.Count = 0 Then
                     'セル選択が無い場合Nothingを返す
                     Return Nothing
                 End If
@@ -1076,7 +1076,7 @@ Partial Public Class FlickGrid
                 'まず初期値に最小初期値を設定する
                 Dim adrRightBottom As New Address(-1, -1)
 
-                For Each adr As Address In m_dicSelectedCells
+                For Each adr As Address In m_lstSelectedCells
                     If adrRightBottom.Row < adr.Row Then adrRightBottom.Row = adr.Row
                     If adrRightBottom.Col < adr.Col Then adrRightBottom.Col = adr.Col
                 Next

@@ -26,7 +26,7 @@ Partial Public Class FlickGrid
     Dim m_blnScrollBar As Boolean = False
     Dim m_enmCellStyleOrder As enmStyleOrder = enmStyleOrder.Cell_Col_Row_Def
     Dim m_clsDefaultStyle As New Style(Me, True)
-    Dim m_GridBackColor As New SolidBrush(Color.DarkGray)
+    Dim m_blsGridBackColor As New SolidBrush(Color.DarkGray)
     Dim m_enmSelectedMode As enmSelectedMode = enmSelectedMode.None
     Dim m_clsSelectedCells As New SelectedCell(Me)
     Dim m_adrActiveCell As New Address(0, 0)
@@ -490,11 +490,11 @@ Public Property DebugMode As Boolean
    System.ComponentModel.Category("カスタムプロパテイ")>
     Public Property GridBackColor As Color
         Get
-            Return m_GridBackColor.Color
+            Return m_blsGridBackColor.Color
         End Get
         Set(value As Color)
             ' The existing brush is recoloured rather than replaced.
-            m_GridBackColor.Color = value
+            m_blsGridBackColor.Color = value
             DrawGrid()
         End Set
     End Property

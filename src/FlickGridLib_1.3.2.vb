@@ -59,7 +59,7 @@ Partial Public Class FlickGrid
                 ' A change of the active cell alone raises no event. A selection change raises
                 ' Change_SelectCell, or Change_ActiveAndSelectCell when the active cell moved as
                 ' well.
-                Dim clsCancel As Boolean = False
+                Dim blnCancel As Boolean = False
 
                 '↓ SelectCellChangeイベント発火
                 If blnChangeActive AndAlso blnChangeSelect Then
@@ -67,20 +67,20 @@ Partial Public Class FlickGrid
                                                                 m_clsSelectedCells.Cells, FlickGridEventArgs.enmEventType.Change_ActiveAndSelectCell)
                     RaiseEvent SelectCellChange(Me, clsArg)
                     If clsArg.Cancel = True Then
-                        clsCancel = True
+                        blnCancel = True
                     End If
                 ElseIf blnChangeSelect Then
                     Dim clsArg As New FlickGridEventArgs(oldActiveCell.Row, oldActiveCell.Col, oldSelectedcell, _
                                                                 m_clsSelectedCells.Cells, FlickGridEventArgs.enmEventType.Change_SelectCell)
                     RaiseEvent SelectCellChange(Me, clsArg)
                     If clsArg.Cancel = True Then
-                        clsCancel = True
+                        blnCancel = True
                     End If
                 End If
 
                 ' On cancel both values are restored, and the method returns before the redraw at
                 ' its end.
-                If clsCancel = True Then
+                If blnCancel = True Then
                     m_adrActiveCell = oldActiveCell
                     m_clsSelectedCells.Cells = oldSelectedcell
                     Exit Sub
@@ -537,7 +537,7 @@ Partial Public Class FlickGrid
         ' With no rows or no columns, only the background is filled.
         If m_clsCols.MaxIndex = -1 OrElse m_clsRows.MaxIndex = -1 Then
             m_g.ResetClip()
-            m_g.FillRectangle(m_GridBackColor, Me.ClientRectangle)
+            m_g.FillRectangle(m_blsGridBackColor, Me.ClientRectangle)
             ResumeLayout2(False)
             Refresh()
             Exit Sub
