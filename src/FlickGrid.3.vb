@@ -739,7 +739,7 @@ Partial Public Class FlickGrid
         ' DefaultHeight must be nonzero here. Example: a Delta of 120 with a default height of 18
         ' gives Ceiling(6.67) = 7. Wheel-up is a positive Delta, so the result is -7 and the view
         ' scrolls toward the top.
-        Dim intRowCount As Integer = CInt(Math.Ceiling(CDbl(Abs(e.Delta) / m_clsRows.DefaultHeight)) * Sign(e.Delta) * -1)
+        Dim intRowCount As Integer = CInt(Math.Ceiling(Abs(e.Delta) / m_clsRows.DefaultHeight) * Sign(e.Delta) * -1)
 
         ' The first scrolled row is clamped so that it never moves into the header rows or past
         ' MaxIndex. With no rows below the header it stays on the first row after the header.

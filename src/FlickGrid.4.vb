@@ -159,9 +159,9 @@ Partial Public Class FlickGrid
         Dim h As Integer
         Dim s As Double
         Dim v As Double
-        Dim R As Double = CDbl(c.R) / 255
-        Dim G As Double = CDbl(c.G) / 255
-        Dim B As Double = CDbl(c.B) / 255
+        Dim R As Double = c.R / 255
+        Dim G As Double = c.G / 255
+        Dim B As Double = c.B / 255
         Dim max As Double = Math.Max(Math.Max(R, G), B)
         Dim min As Double = Math.Min(Math.Min(R, G), B)
         If max - min <> 0 Then

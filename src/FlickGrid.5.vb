@@ -118,7 +118,7 @@ Partial Public Class FlickGrid
                 If clsType.GetProperty("Count") IsNot Nothing Then
                     ' Count is read by reflection, so any type exposing a public Count
                     ' property works here.
-                    intCount = CInt(clsType.GetProperty("Count").GetValue(CObj(m_objDataSource), Nothing))
+                    intCount = CInt(clsType.GetProperty("Count").GetValue(m_objDataSource, Nothing))
                 End If
             End If
 
@@ -139,7 +139,7 @@ Partial Public Class FlickGrid
                     If clsType.GetProperty("Item", {GetType(Integer)}) IsNot Nothing Then
                         Dim clsPropertyInfo As PropertyInfo = clsType.GetProperty("Item", {GetType(Integer)})
                         For i = 0 To intCount - 1
-                            objDataSource(i) = clsPropertyInfo.GetValue(CObj(m_objDataSource), New Object() {i})
+                            objDataSource(i) = clsPropertyInfo.GetValue(m_objDataSource, New Object() {i})
                         Next
                     Else
                         CType(m_objDataSource, Collections.ICollection).CopyTo(objDataSource, 0)

@@ -337,7 +337,7 @@ Partial Public Class FlickGrid
                     ' The inserted rows push the old top row down by AutoAddCount, so MostIndex2
                     ' follows it and the view does not jump. Example: HeaderBottomRowIndex 0 and
                     ' AutoAddCount 10 move the top row from index 1 to 11.
-                    m_clsRows.MostIndex2 = CInt(m_clsRows.AutoAddCount + (m_clsRows.HeaderBottomRowIndex + 1))
+                    m_clsRows.MostIndex2 = m_clsRows.AutoAddCount + (m_clsRows.HeaderBottomRowIndex + 1)
 
                     arg.EventType = FlickGridEventArgs.enmEventType.AutoAddAfter
                     RaiseEvent CellAutoAdd(Me, arg)
@@ -445,7 +445,7 @@ Partial Public Class FlickGrid
                         m_clsCols.Insert2(m_clsCols.HeaderRightColIndex + 1)
                     Next
 
-                    m_clsCols.MostIndex2 = CInt(m_clsCols.AutoAddCount + (m_clsCols.HeaderRightColIndex + 1))
+                    m_clsCols.MostIndex2 = m_clsCols.AutoAddCount + (m_clsCols.HeaderRightColIndex + 1)
 
                     arg.EventType = FlickGridEventArgs.enmEventType.AutoAddAfter
                     RaiseEvent CellAutoAdd(Me, arg)
