@@ -201,7 +201,6 @@ Partial Public Class FlickGrid
                         objCurColData.Dispose()
                         objCurColData = Nothing
                     End If
-                Else
                 End If
             Next
 

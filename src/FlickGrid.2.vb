@@ -912,8 +912,6 @@ Partial Public Class FlickGrid
     ''' プレビューキー押下イベント
     ''' </summary>
     Private Sub AGrid_PreviewKeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.PreviewKeyDownEventArgs) Handles Me.PreviewKeyDown
-        Dim UpdateEndLFlg As Boolean = True
-
         'キー操作によるカーソル移動
         Dim Shift As Boolean
         Dim Ctrl As Boolean

@@ -99,14 +99,9 @@ Partial Public Class FlickGrid
                 intMouseRow = m_clsRows.MaxIndex
                 intMouseCol = m_clsCols.MaxIndex
             Case enmIsHeaderCell.RowHeader
-                intMouseRow = intMouseRow
                 intMouseCol = m_clsCols.MaxIndex
             Case enmIsHeaderCell.ColHeader
                 intMouseRow = m_clsRows.MaxIndex
-                intMouseCol = intMouseCol
-            Case enmIsHeaderCell.None
-                intMouseRow = intMouseRow
-                intMouseCol = intMouseCol
 
         End Select
 
@@ -134,8 +129,6 @@ Partial Public Class FlickGrid
         ' clicked row and column first. A header press starts just after the header and runs to
         ' MaxIndex.
         Call SelectCell(intStepRow, intStepCol, intEdRow, intEdCol, intMouseRow, intMouseCol, Nothing, Nothing, blnShift, blnControl, enmIsHeaderCell)
-        intMouseRow = intEdRow
-        intMouseCol = intEdCol
 
     End Sub
     Private Sub SelectCell(ByRef intStepRow As Integer, ByRef intStepCol As Integer, ByRef intNewRow As Integer, ByRef intNewCol As Integer, ByRef intEdRow As Integer, ByRef intEdCol As Integer, ByRef blnNextRow As Boolean, ByRef blnNextCol As Boolean, ByRef blnShift As Boolean, ByRef blnControl As Boolean, ByRef enmIsHeaderCell As enmIsHeaderCell)
@@ -343,9 +336,6 @@ Partial Public Class FlickGrid
 
         Dim cellData As CellData
         Dim objValue As Object
-
-        'Size change?
-        Dim blnHnd As Boolean = True
 
         cellData = m_clsCells.Cells2(intMouseRow, intMouseCol)
         objValue = Nothing

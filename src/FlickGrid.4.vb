@@ -483,9 +483,8 @@ Partial Public Class FlickGrid
         With Me
             Dim hgtC As Integer = Me.ClientRectangle.Height
             Dim wdtC As Integer = Me.ClientRectangle.Width
-            Dim hgtSb, wdtLeftHead As Integer
+            Dim wdtLeftHead As Integer
             Dim iTopAdj, iLftAdj As Integer
-            Dim hgtAll, wdtAll As Integer
             Dim hgtTopHead As Integer
             Dim blnVS, blnHS As Boolean
             wY = 0

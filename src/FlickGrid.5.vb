@@ -226,7 +226,6 @@ Partial Public Class FlickGrid
                                         m_clsCells.Cells(i, j).DataValue = objTempData.GetType().GetProperty(clsBasePropertyInfo.Name).GetValue(objTempData, Nothing)
                                     Next
                                 Next
-                            Else
                             End If
                             clsBasePropertyInfo = Nothing
                             clsBasePropertyInfoarr = Nothing
@@ -269,20 +268,17 @@ Partial Public Class FlickGrid
                                         m_clsCells.Cells(i, j).DataValue = objTempData.GetType().GetField(clsBaseFieldInfo.Name).GetValue(objTempData)
                                     Next
                                 Next
-                            Else
                             End If
                             clsBaseFieldInfo = Nothing
                             clsBaseFieldInfoarr = Nothing
                             lstUseFieldInfo.Clear()
                             lstUseFieldInfo = Nothing
 
-                        Else
                         End If
                     End If
                     objDataSource = Nothing
                     clsType = Nothing
                 End If
-            Else
             End If
         End If
 

@@ -189,7 +189,7 @@ Partial Public Class FlickGrid
     ''' Public suspension uses its own flag, separate from internal operations, so neither side
     ''' resumes base layout while the other still holds it.
     ''' </summary>
-    Public Sub SuspendLayout()
+    Public Shadows Sub SuspendLayout()
         If Not m_blnSuspendLayouted AndAlso Not m_blnSuspendLayouted2 Then MyBase.SuspendLayout()
         m_blnSuspendLayouted = True
     End Sub

@@ -173,7 +173,6 @@ Partial Public Class FlickGrid
                         objCurRowData.Dispose()
                         objCurRowData = Nothing
                     End If
-                Else
                 End If
             Next
 
@@ -203,7 +202,6 @@ Partial Public Class FlickGrid
             m_clsOwnerGrid.ResumeLayout2(False)
             Me.MeRedraw()
 
-            Exit Sub
         End Sub
         ''' <summary>
         ''' Moves every later row entry down one key. The loop must run ascending: key i - 1 has
@@ -267,8 +265,6 @@ Partial Public Class FlickGrid
             '再描画
             m_clsOwnerGrid.ResumeLayout2(False)
             Me.MeRedraw()
-
-            Exit Sub
 
         End Sub
         Friend Sub Insert2(ByVal Row As Integer)
