@@ -49,7 +49,7 @@ Partial Public Class FlickGrid
 
 #End Region
 
-#Region "作成中"
+#Region "セル結合"
 
     ''' <summary>
     ''' Clears every merge that touches the given rectangle, including the cells of such a merge
