@@ -919,8 +919,8 @@ Partial Public Class FlickGrid
         Dim EndLFlg As Boolean
         Dim nC As Integer
         Dim nR As Integer
-        Dim nCMin As Integer
-        Dim nRMin As Integer
+        Dim nCEd As Integer
+        Dim nREd As Integer
 
         'Ｘ方向、Ｙ方向移動幅(サインで表す)
         Dim MoveSgnY As Integer
@@ -929,7 +929,7 @@ Partial Public Class FlickGrid
         Dim ActiveCell As Address
         Dim SelectedCellClone As List(Of Address)
 
-        Dim CellChange As Boolean
+        Dim ChangeCancelled As Boolean
         Dim ActiveCellChange As Boolean
         Dim SelectCellChanged As Boolean
 
@@ -1259,26 +1259,26 @@ Partial Public Class FlickGrid
         End If
 
         If e.KeyCode = Keys.Up Then
-            nRMin = m_clsRows.HeaderBottomRowIndex + 1
+            nREd = m_clsRows.HeaderBottomRowIndex + 1
 
         ElseIf e.KeyCode = Keys.Down Then
             ' For Down and Right the bound is the last index, so the sign is 0 once the cursor is
             ' there.
-            nRMin = m_clsRows.MaxIndex
+            nREd = m_clsRows.MaxIndex
 
         ElseIf e.KeyCode = Keys.Left Then
-            nCMin = m_clsCols.HeaderRightColIndex + 1
+            nCEd = m_clsCols.HeaderRightColIndex + 1
 
         ElseIf e.KeyCode = Keys.Right Then
-            nCMin = m_clsCols.MaxIndex
+            nCEd = m_clsCols.MaxIndex
 
         ElseIf e.KeyCode = Keys.Home Then
-            nRMin = m_adrActiveCell.Row
-            nCMin = m_adrActiveCell.Col
+            nREd = m_adrActiveCell.Row
+            nCEd = m_adrActiveCell.Col
 
         ElseIf e.KeyCode = Keys.End Then
-            nRMin = m_clsRows.HeaderBottomRowIndex + 1
-            nCMin = m_clsCols.HeaderRightColIndex + 1
+            nREd = m_clsRows.HeaderBottomRowIndex + 1
+            nCEd = m_clsCols.HeaderRightColIndex + 1
 
         ElseIf e.KeyCode = Keys.PageUp Then
 
@@ -1289,11 +1289,11 @@ Partial Public Class FlickGrid
         If e.KeyCode = Keys.Up OrElse _
            e.KeyCode = Keys.Down Then
             '縦方向移動幅
-            MoveSgnY = Math.Sign(nRMin - nR)
+            MoveSgnY = Math.Sign(nREd - nR)
 
         ElseIf e.KeyCode = Keys.Left OrElse _
                e.KeyCode = Keys.Right Then
-            MoveSgnX = Math.Sign(nCMin - nC)
+            MoveSgnX = Math.Sign(nCEd - nC)
 
         ElseIf e.KeyCode = Keys.Home Then
             If Ctrl = False Then
@@ -1362,8 +1362,8 @@ Partial Public Class FlickGrid
         SelectCell(MoveSgnY, _
                    MoveSgnX, _
                    nR, nC, _
-                   nRMin, _
-                   nCMin, _
+                   nREd, _
+                   nCEd, _
                    EndLFlg, _
                    IsInputKey, _
                    Shift, _
@@ -1375,7 +1375,7 @@ Partial Public Class FlickGrid
 
         SelectCellChanged = Not GetSelectedCellsEquals(m_clsSelectedCells.Cells, SelectedCellClone)
 
-        CellChange = False
+        ChangeCancelled = False
 
         ' A change to both the active cell and the selection raises Change_ActiveAndSelectCell. A
         ' selection-only change raises Change_SelectCell. An active-cell change with the same
@@ -1387,7 +1387,7 @@ Partial Public Class FlickGrid
                                                 Change_ActiveAndSelectCell)
             RaiseEvent SelectCellChange(Me, SelEv)
 
-            If SelEv.Cancel Then CellChange = True
+            If SelEv.Cancel Then ChangeCancelled = True
 
         ElseIf SelectCellChanged Then
 
@@ -1397,13 +1397,13 @@ Partial Public Class FlickGrid
                                                 Change_SelectCell)
             RaiseEvent SelectCellChange(Me, SelEv)
 
-            If SelEv.Cancel Then CellChange = True
+            If SelEv.Cancel Then ChangeCancelled = True
 
         End If
 
         ' A cancelled change puts back the snapshot taken before SelectCell and returns before
         ' scrolling and redrawing.
-        If CellChange Then
+        If ChangeCancelled Then
             m_adrActiveCell = ActiveCell
             m_clsSelectedCells.Cells = SelectedCellClone
             Exit Sub
