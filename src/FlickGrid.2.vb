@@ -807,13 +807,13 @@ Partial Public Class FlickGrid
 
                 ' Row modes store column -1 to select the whole row, and column modes store row -1
                 ' to select the whole column.
-                m_clsSelectedCells.Cells.Add(New Address(wR, (-1)))
+                m_clsSelectedCells.Cells.Add(New Address(wR, -1))
 
             Case enmSelectedMode.SingleCol, _
                  enmSelectedMode.RangeCol, _
                  enmSelectedMode.MultiCol
 
-                m_clsSelectedCells.Cells.Add(New Address((-1), wC))
+                m_clsSelectedCells.Cells.Add(New Address(-1, wC))
 
             Case Else
                 m_clsSelectedCells.Cells.Add(New Address(wR, wC))
@@ -965,7 +965,7 @@ Partial Public Class FlickGrid
 
             ' Up on the top row, Down or Right on the last one, and Left on the left column call
             ' AutoAddRowCol before the move is worked out.
-            AutoAddRowCol((-1), 0)
+            AutoAddRowCol(-1, 0)
 
         ElseIf e.KeyCode = Keys.Down AndAlso _
                m_adrActiveCell.Row = m_clsRows.LeastIndex(False) Then
@@ -976,7 +976,7 @@ Partial Public Class FlickGrid
         ElseIf e.KeyCode = Keys.Left AndAlso _
                m_adrActiveCell.Col = m_clsCols.MostIndex2 Then
 
-            AutoAddRowCol(0, (-1))
+            AutoAddRowCol(0, -1)
 
         ElseIf e.KeyCode = Keys.Right AndAlso _
                m_adrActiveCell.Col = m_clsCols.LeastIndex(False) Then
@@ -1326,8 +1326,8 @@ Partial Public Class FlickGrid
                 Select Case m_enmSelectedMode
                     Case enmSelectedMode.None
                         ' None moves both ways, as Ctrl+End does.
-                        MoveSgnY = (-1)
-                        MoveSgnX = (-1)
+                        MoveSgnY = -1
+                        MoveSgnX = -1
 
                     Case enmSelectedMode.SingleCol, _
                          enmSelectedMode.RangeCol, _
@@ -1335,15 +1335,15 @@ Partial Public Class FlickGrid
 
                         ' Column modes move only vertically for End. Every other mode moves only
                         ' horizontally.
-                        MoveSgnY = (-1)
+                        MoveSgnY = -1
 
                     Case Else
-                        MoveSgnX = (-1)
+                        MoveSgnX = -1
                 End Select
 
             Else
-                MoveSgnY = (-1)
-                MoveSgnX = (-1)
+                MoveSgnY = -1
+                MoveSgnX = -1
             End If
 
         ElseIf e.KeyCode = Keys.PageUp Then
