@@ -72,8 +72,6 @@ Partial Public Class FlickGrid
     Dim m_objResizeRowCol As Object = Nothing
     Dim m_intAdjustX As Integer = 0
     Dim m_intAdjustY As Integer = 0
-    Dim m_dlbScrRatioV As Double
-    Dim m_dlbScrRatioH As Double
     Dim m_penSelectedCell As New Pen(Color.Black, 1)
     Dim m_Img As Bitmap
     Dim m_g As Graphics
@@ -85,7 +83,6 @@ Partial Public Class FlickGrid
     Dim wH As Integer
     Dim wS As String
     Dim wAdr As Address
-    Dim wBls As Brush
     Dim wSf As New StringFormat
     Dim wTxtA As ContentAlignment
     Dim wImgA As ContentAlignment
