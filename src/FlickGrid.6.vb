@@ -12,7 +12,7 @@ Imports System.Runtime.CompilerServices
 Partial Public Class FlickGrid
     Inherits System.Windows.Forms.UserControl
 
-#Region "■ Col Properties(...)"
+#Region "■ Col Properties"
 
     ''' <summary>
     ''' 列コレクション基底クラス
@@ -398,7 +398,7 @@ Partial Public Class FlickGrid
 
 #End Region
 
-#Region "■ Cell Properties(...)"
+#Region "■ Cell Properties"
 
     ''' <summary>
     ''' セル設定情報基底クラス

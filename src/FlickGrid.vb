@@ -44,7 +44,7 @@ Partial Public Class FlickGrid
 
 #End Region '############################################################################
 
-#Region "定数"
+#Region "レイアウト停止フラグ"
 
     ''' <summary>
     ''' Set by the public SuspendLayout and cleared by ResumeLayout.

@@ -519,7 +519,7 @@ Partial Public Class FlickGrid
 
 #End Region
 
-#Region "  Shared  "
+#Region "  Rows  "
 
         ''' <summary>
         ''' Reading a row that has no entry creates and stores one, so the dictionary grows on
