@@ -633,7 +633,8 @@ Partial Public Class FlickGrid
 
         ' Timer ticks arrive on a thread-pool thread. Each tick keeps 90% of the remaining offset.
         ' Example: 50 pixels falls below 1 after 38 ticks, about 760 ms at 20 ms per tick. The
-        ' timer then stops. A tick that arrives after the grid is disposed does nothing.
+        ' timer then stops. A tick that arrives after the grid is disposed does nothing, and so does
+        ' one whose Invoke finds the grid's window handle gone, even if it went after the test.
         If Me.IsDisposed Then Exit Sub
         If Me.InvokeRequired Then
             m_dblOffsetXBk *= 0.9
@@ -643,7 +644,10 @@ Partial Public Class FlickGrid
                 ThTimer.Change(Timeout.Infinite, 0)
             Else
                 ' Moving and drawing must run on the UI thread, so the tick is marshalled there.
-                Invoke(CallThTimerTick, sender)
+                Try
+                    Invoke(CallThTimerTick, sender)
+                Catch ex As InvalidOperationException When Not IsHandleCreated
+                End Try
             End If
             Exit Sub
         End If

@@ -34,6 +34,11 @@ Public Class TestGrid
         Cursor.Position = New Point(ptStart.X, ptStart.Y - intUp)
         MoveTo(100, 150 - intUp)
     End Sub
+    ''' <summary>グリッドをフォームから外し、ウィンドウハンドルを破棄します（グリッド自体は破棄しません）。</summary>
+    Public Sub TakeOffFormAndDestroyHandle()
+        Parent = Nothing
+        DestroyHandle()
+    End Sub
     Public Sub Key(k As Keys)
         OnPreviewKeyDown(New PreviewKeyDownEventArgs(k))
     End Sub

@@ -203,6 +203,22 @@ Public Class InputTests
     End Sub
 
     <Fact>
+    Public Sub AGlideTickOnAGridWithoutItsWindowHandleDoesNothing()
+        g.Rows.MaxIndex = 100
+        g.FlickScroll = True
+        g.DragUp(60)
+        g.Up(100, 90)
+        Dim frmHost As Form = g.FindForm()
+        g.TakeOffFormAndDestroyHandle()
+        Dim intMost As Integer = g.Rows.MostIndex
+        '20 msごとの刻みを十数回待つ間、ハンドルのないグリッドは動かず、実行も終わらない
+        Threading.Thread.Sleep(300)
+        Assert.Equal(intMost, g.Rows.MostIndex)
+        g.Dispose()
+        frmHost.Dispose()
+    End Sub
+
+    <Fact>
     Public Sub RowsTrimmedAtTheTopDuringAFlickKeepTheViewInPlace()
         g.Rows.MaxIndex = 20
         g.Rows.AutoAddCount = 5
